@@ -216,7 +216,7 @@ Public Class cls_EMU_System
     ''' </summary>
     Public Sub EMSplit(ByRef TheString As String, ByRef TheStringArray() As String, ByVal TheSeperator As String)
         Dim TheStringList As New List(Of String)
-        Dim StartPos As Long = 0
+        Dim StartPos As Integer = 0
         Try
             Dim FoundPos As Long
             StartPos = 1
