@@ -774,7 +774,8 @@ Public Class frm_Main
             Dim proc As New Process()
             Dim FileName As String
             FileName = TheTempPath & "\" & "RegisterListeBasic.bat"
-            proc.StartInfo.FileName = """" & FileName & """"
+            proc.StartInfo.FileName = "cmd.exe"
+            proc.StartInfo.Arguments = "/c """ & FileName & """"
             proc.StartInfo.UseShellExecute = True
             proc.StartInfo.Verb = "runas"
             proc.Start()
@@ -980,7 +981,7 @@ Public Class frm_Main
     Sub StartAlreTix()
         Try
             Dim Proc As New Process()
-            Dim Prog = """" & GV_SoftwareApp_FP & "\AlreTixXp.exe"""
+            Dim Prog = GV_SoftwareApp_FP & "\AlreTixXp.exe"
             Proc.StartInfo.FileName = Prog
             Proc.StartInfo.UseShellExecute = False
             Proc.Start()
