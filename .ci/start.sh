@@ -1,7 +1,11 @@
 #!/usr/bin/env bash
 # Starts "Start AlreTix" under Mono on the display (Xvfb when none is set), with the stand-ins.
+# Mono runs the program through a copy of itself named "Start AlreTix", so that the process
+# carries the program's name as on Windows (the single-instance check looks for it).
 cd "$(dirname "$0")/.."
 bash .ci/install.sh || exit 1
 source .ci/env.sh
 dotnet build 003_StartAlreTix/src/StartAlreTix.vbproj -nologo -v q || exit 1
-exec mono "003_StartAlreTix/src/bin/Debug/net48/Start AlreTix.exe" "$@"
+bin=003_StartAlreTix/src/bin/Debug/net48
+[ -x "$bin/Start AlreTix" ] || cp "$(readlink -f "$(command -v mono)")" "$bin/Start AlreTix"
+exec "$bin/Start AlreTix" "$bin/Start AlreTix.exe" "$@"

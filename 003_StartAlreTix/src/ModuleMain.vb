@@ -131,6 +131,8 @@ Module ModuleMain
 
                 Dim UpdaterExe = New FileInfo(Path.Combine(myUpdaterDir.FullName, "StartAlretixUpdater.exe"))
 
+                Call New StartAlreTixNetExt.frm_UpdateMessage().ShowDialog()
+
                 Try
                     Dim Params = """" & MyApplicationPath.FullName & """"
                     System.Diagnostics.Process.Start(UpdaterExe.FullName, """" & MyApplicationPath.FullName & """")

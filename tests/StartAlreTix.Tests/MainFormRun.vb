@@ -15,16 +15,19 @@ Friend Class MainFormRun
     Public OnTick As Action(Of StartAlreTixNetExt.frm_Main)
     Private ReadOnly m_Answered As New HashSet(Of Form)
 
-    Public Sub Run(Optional ByVal TheSeconds As Integer = 60)
+    ''' <summary>
+    ''' Runs TheStart (default: frm_Main shown as a dialog) on an STA thread, answering the dialogs.
+    ''' </summary>
+    Public Sub Run(Optional ByVal TheStart As Action = Nothing, Optional ByVal TheSeconds As Integer = 60)
         Dim TheError As Exception = Nothing
+        If TheStart Is Nothing Then TheStart = Sub() Call New StartAlreTixNetExt.frm_Main(AppDomain.CurrentDomain.BaseDirectory).ShowDialog()
         Dim TheThread As New Threading.Thread(
             Sub()
                 Try
-                    Dim TheForm As New StartAlreTixNetExt.frm_Main(AppDomain.CurrentDomain.BaseDirectory)
                     Dim TheTimer As New Timer With {.Interval = 150}
-                    AddHandler TheTimer.Tick, Sub() Tick(TheForm)
+                    AddHandler TheTimer.Tick, Sub() Tick()
                     TheTimer.Start()
-                    TheForm.ShowDialog()
+                    TheStart()
                     TheTimer.Stop()
                 Catch ex As Exception
                     TheError = ex
@@ -36,7 +39,7 @@ Friend Class MainFormRun
         If TheError IsNot Nothing Then Throw New Exception("frm_Main failed", TheError)
     End Sub
 
-    Private Sub Tick(ByVal TheMain As StartAlreTixNetExt.frm_Main)
+    Private Sub Tick()
         For Each TheForm In Application.OpenForms.Cast(Of Form).ToList
             If m_Answered.Contains(TheForm) OrElse Not TheForm.Visible OrElse TheForm.InvokeRequired Then Continue For
             Select Case TheForm.GetType.Name
@@ -60,9 +63,14 @@ Friend Class MainFormRun
                         TheDialog.SelectedPath = ThePath
                         CType(FieldOf(TheDialog, "okButton"), Button).PerformClick()
                     End If
+                Case "frm_UpdateMessage", "FormDeinstall"
+                    m_Answered.Add(TheForm)
+                    Messages.Add(TheForm.Text)
+                    TheForm.BeginInvoke(New MethodInvoker(AddressOf CType(If(TheForm.AcceptButton, TheForm.Controls("Button1")), Button).PerformClick))
             End Select
         Next
-        If Not TheMain.IsDisposed AndAlso OnTick IsNot Nothing Then OnTick(TheMain)
+        Dim TheMain = Application.OpenForms.OfType(Of StartAlreTixNetExt.frm_Main).FirstOrDefault(Function(f) Not f.InvokeRequired)
+        If TheMain IsNot Nothing AndAlso OnTick IsNot Nothing Then OnTick(TheMain)
     End Sub
 
     Private Shared Function FieldOf(ByVal TheObject As Object, ByVal TheName As String) As Object

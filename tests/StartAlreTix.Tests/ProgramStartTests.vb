@@ -1,37 +1,59 @@
 Imports System.Diagnostics
 
 ''' <summary>
-''' Starts the built "Start AlreTix.exe" under Mono on the test display and looks for its window.
+''' Starts the built "Start AlreTix.exe" as the start command does (through a copy of Mono named
+''' "Start AlreTix", so the process carries the program's name) on the test display.
 ''' </summary>
 Public Class ProgramStartTests
 
+    Friend Shared Function StartProgram(ByVal TheHome As String) As Process
+        Dim TheFolder = AppDomain.CurrentDomain.BaseDirectory
+        Dim TheHost = Path.Combine(TheFolder, "Start AlreTix")
+        If Not File.Exists(TheHost) Then
+            File.Copy("/usr/bin/mono-sgen", TheHost)
+            Process.Start("chmod", "+x """ & TheHost & """").WaitForExit()
+        End If
+        Dim TheInfo As New ProcessStartInfo(TheHost, """" & Path.Combine(TheFolder, "Start AlreTix.exe") & """") With {.UseShellExecute = False}
+        TheInfo.EnvironmentVariables("HOME") = TheHome
+        Return Process.Start(TheInfo)
+    End Function
+
+    Private Shared Function WindowShown(ByVal TheTitle As String, ByVal TheProgram As Process) As Boolean
+        Dim TheEnd = Date.Now.AddSeconds(60)
+        While Date.Now < TheEnd AndAlso Not TheProgram.HasExited
+            Using TheTree = Process.Start(New ProcessStartInfo("xwininfo", "-root -tree") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+                If TheTree.StandardOutput.ReadToEnd().Contains("""" & TheTitle & """") Then Return True
+            End Using
+            Threading.Thread.Sleep(500)
+        End While
+        Return False
+    End Function
+
     <Fact>
     Public Sub TheStartWindowOpens()
-        Dim TheHome = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "alretix-start-" & Guid.NewGuid.ToString("N"))).FullName
-        Dim TheExe = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Start AlreTix.exe")
-        Dim TheInfo As New ProcessStartInfo("mono", """" & TheExe & """") With {.UseShellExecute = False}
-        TheInfo.EnvironmentVariables("HOME") = TheHome
-        TheInfo.EnvironmentVariables("MONO_IOMAP") = "all"
-        Using TheProgram = Process.Start(TheInfo)
+        Dim TheStation As New Workstation(False)
+        Using TheProgram = StartProgram(TheStation.Root)
             Try
-                Dim TheWindowFound = False
-                Dim TheEnd = Date.Now.AddSeconds(60)
-                While Not TheWindowFound AndAlso Date.Now < TheEnd AndAlso Not TheProgram.HasExited
-                    Threading.Thread.Sleep(500)
-                    TheWindowFound = ReadWindowTree().Contains("""AlreTix Start""")
-                End While
-                Assert.True(TheWindowFound, "no window ""AlreTix Start"" on the display")
+                Assert.True(WindowShown("AlreTix Start", TheProgram), "no window ""AlreTix Start"" on the display")
             Finally
                 If Not TheProgram.HasExited Then TheProgram.Kill()
             End Try
         End Using
     End Sub
 
-    Private Shared Function ReadWindowTree() As String
-        Using TheTree = Process.Start(New ProcessStartInfo("xwininfo", "-root -tree") With {.UseShellExecute = False, .RedirectStandardOutput = True})
-            Dim TheText = TheTree.StandardOutput.ReadToEnd()
-            TheTree.WaitForExit()
-            Return TheText
+    <Fact>
+    Public Sub ASecondStartEndsTheFirst()
+        Dim TheStation As New Workstation(False)
+        Using TheFirst = StartProgram(TheStation.Root)
+            Assert.True(WindowShown("AlreTix Start", TheFirst))
+            Using TheSecond = StartProgram(TheStation.Root)
+                Try
+                    Assert.True(TheFirst.WaitForExit(30000), "the first start still runs")
+                    Assert.False(TheSecond.HasExited)
+                Finally
+                    If Not TheSecond.HasExited Then TheSecond.Kill()
+                End Try
+            End Using
         End Using
-    End Function
+    End Sub
 End Class

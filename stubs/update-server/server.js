@@ -1,0 +1,31 @@
+// Stand-in for the update server https://update.example/ (no such server can be had here):
+// serves the files of one folder over HTTPS on 127.0.0.1, with the test certificate that
+// certs.sh makes for update.example. A missing file answers 404.
+// node server.js FOLDER [PORT]
+'use strict';
+const https = require('https');
+const fs = require('fs');
+const path = require('path');
+
+const root = path.resolve(process.argv[2] || '.');
+const port = Number(process.argv[3] || 443);
+const certs = path.join(__dirname, 'certs');
+const options = {
+  key: fs.readFileSync(path.join(certs, 'update.example.key')),
+  cert: fs.readFileSync(path.join(certs, 'update.example.crt')),
+};
+
+https.createServer(options, (req, res) => {
+  const file = path.join(root, decodeURIComponent(new URL(req.url, 'https://update.example').pathname));
+  if (!file.startsWith(root + path.sep)) {
+    res.writeHead(403).end();
+    return;
+  }
+  fs.readFile(file, (err, data) => {
+    if (err) {
+      res.writeHead(404).end();
+    } else {
+      res.writeHead(200, { 'Content-Type': 'application/octet-stream', 'Content-Length': data.length }).end(data);
+    }
+  });
+}).listen(port, '127.0.0.1', () => console.log(`update server on https://127.0.0.1:${port}/ serving ${root}`));
