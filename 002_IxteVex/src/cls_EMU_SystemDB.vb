@@ -284,6 +284,7 @@ Public Class cls_EMU_SystemDB
         Try
             GL_ServerName(TheConnectNo) = TheServername
             GL_CatalogName(TheConnectNo) = TheDatabaseName
+            GL_DatabaseName(TheConnectNo) = TheDatabaseName
             GL_IP(TheConnectNo) = TheIP
             GL_ServerConnection(TheConnectNo) = New ServerConnection(GL_ServerName(TheConnectNo), TheUser, ThePW)
             GL_Server(TheConnectNo) = New Server(GL_ServerConnection(TheConnectNo))

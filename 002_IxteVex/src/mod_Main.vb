@@ -371,7 +371,7 @@ Module mod_Main
     ''' Passing Nothing as lpString deletes the key, and passing Nothing as lpKeyName deletes the
     ''' whole section. A nonzero return means the write succeeded.
     ''' </summary>
-    Public Declare Function WritePrivateProfileString Lib "kernel32" Alias "WritePrivateProfileStringA" (ByVal lpApplicationName As String, ByVal lpKeyName As String, ByVal lpString As String, ByVal lpFileName As String) As Long
+    Public Declare Function WritePrivateProfileString Lib "kernel32" Alias "WritePrivateProfileStringA" (<Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.LPStr)> ByVal lpApplicationName As String, <Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.LPStr)> ByVal lpKeyName As String, <Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.LPStr)> ByVal lpString As String, <Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.LPStr)> ByVal lpFileName As String) As Long
     ''' <summary>
     ''' lpszLocalName is a drive such as "Z:", and lpszRemoteName must be a buffer already sized to
     ''' cbRemoteName characters. If the buffer is too small, the call fails and cbRemoteName comes

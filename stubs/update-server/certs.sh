@@ -7,7 +7,7 @@ dir="$(cd "$(dirname "$0")" && pwd)/certs"
 [ -f "$dir/update.example.crt" ] && [ -f /usr/local/share/ca-certificates/alretix-test-ca.crt ] && exit 0
 mkdir -p "$dir"
 cd "$dir"
-openssl req -x509 -newkey rsa:2048 -nodes -days 3650 -subj "/CN=AlreTix Test CA" \
+openssl req -x509 -newkey rsa:2048 -nodes -days 3650 -subj "/CN=AlreTix Test CA $(date +%s%N)" \
   -keyout ca.key -out ca.crt 2>/dev/null
 openssl req -newkey rsa:2048 -nodes -subj "/CN=update.example" \
   -keyout update.example.key -out update.example.csr 2>/dev/null

@@ -1,21 +1,24 @@
-// Stand-in for the update server https://update.example/ (no such server can be had here):
-// serves the files of one folder over HTTPS on 127.0.0.1, with the test certificate that
-// certs.sh makes for update.example. A missing file answers 404.
-// node server.js FOLDER [PORT]
+// Stand-in for the vendor's web server (https://update.example/, http://update.example/ and
+// http://update.vendor.example/; no such server can be had here): serves the files of one
+// folder over HTTPS and HTTP on 127.0.0.1, HTTPS with the test certificate that certs.sh makes
+// for update.example. A missing file answers 404.
+// node server.js FOLDER [HTTPS_PORT] [HTTP_PORT]
 'use strict';
 const https = require('https');
+const http = require('http');
 const fs = require('fs');
 const path = require('path');
 
 const root = path.resolve(process.argv[2] || '.');
 const port = Number(process.argv[3] || 443);
+const httpPort = Number(process.argv[4] || 80);
 const certs = path.join(__dirname, 'certs');
 const options = {
   key: fs.readFileSync(path.join(certs, 'update.example.key')),
   cert: fs.readFileSync(path.join(certs, 'update.example.crt')),
 };
 
-https.createServer(options, (req, res) => {
+function serve(req, res) {
   const file = path.join(root, decodeURIComponent(new URL(req.url, 'https://update.example').pathname));
   if (!file.startsWith(root + path.sep)) {
     res.writeHead(403).end();
@@ -28,4 +31,8 @@ https.createServer(options, (req, res) => {
       res.writeHead(200, { 'Content-Type': 'application/octet-stream', 'Content-Length': data.length }).end(data);
     }
   });
-}).listen(port, '127.0.0.1', () => console.log(`update server on https://127.0.0.1:${port}/ serving ${root}`));
+}
+
+http.createServer(serve).listen(httpPort, '127.0.0.1', () =>
+  https.createServer(options, serve).listen(port, '127.0.0.1', () =>
+    console.log(`update server on https://127.0.0.1:${port}/ and http://127.0.0.1:${httpPort}/ serving ${root}`)));

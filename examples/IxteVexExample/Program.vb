@@ -1,0 +1,138 @@
+''' <summary>
+''' IxteVex's jobs one after the other, on settings and folders made here, against the SFTP, web
+''' and mail server stand-ins (started by .ci/example-ixtevex.sh):
+''' IxteVexExample BASEFOLDER SERVERFOLDER
+''' BASEFOLDER holds the customer's side (settings' paths, reports, installed programs);
+''' SERVERFOLDER is the folder that the SFTP and web stand-ins serve.
+''' </summary>
+Module Program
+
+    ''' <summary>The e-mail transfer's settings are keys of the report INI that the provider sets.</summary>
+    Private Declare Function WritePrivateProfileString Lib "kernel32" Alias "WritePrivateProfileStringA" (ByVal lpApplicationName As String, ByVal lpKeyName As String, ByVal lpString As String, ByVal lpFileName As String) As Long
+
+    Private m_Base As String
+    Private m_Server As String
+
+    <STAThread>
+    Sub Main(ByVal TheArgs() As String)
+        m_Base = Directory.CreateDirectory(TheArgs(0)).FullName
+        m_Server = Directory.CreateDirectory(TheArgs(1)).FullName
+        PrepareCustomer()
+
+        Dim TheSystem As New IxteVex.cls_EMU_System
+        Dim TheNet As New IxteVex.cls_EMU_NetConnection
+        Dim TheWeb As New IxteVex.cls_EMU_WebConnection(False)
+        Dim TheIni = TheNet.P_VCOF_Net_Update_IniFile_FPN
+
+        ShowStep("KundenDaten (System01jxp, System02jxp)")
+        TheNet.KundenDaten()
+        Dim TheDB As New IxteVex.cls_EMU_SystemDB
+        For i = 1 To 2
+            Console.WriteLine("  System{0}: Datenbank {1} auf Server {2}", i, TheDB.CatalogName(i), TheDB.ServerName(i))
+        Next
+
+        ShowStep("WriteAllGlobalSystemInfos (Kundennummer aus der Datenbank, sonst 999999)")
+        TheSystem.WriteAllGlobalSystemInfos()
+        Console.WriteLine("  Hauptkundennummer={0}, SaveForEmail={1}", TheSystem.ReadPrivateProfileString("Global", "Hauptkundennummer", TheIni), TheSystem.ReadPrivateProfileString("Global", "SaveForEmail", TheIni))
+        ShowServerFile("RelatingClients/999999/Info.compcrypt")
+
+        ShowStep("WriteAllSystemInfosTry")
+        TheSystem.WriteAllSystemInfosTry(1, Now.ToString, Nothing, Nothing)
+        Console.WriteLine("  [System1] LastTryUpdate={0}, Database={1}, FileDSN={2}", TheSystem.ReadPrivateProfileString("System1", "LastTryUpdate", TheIni), TheSystem.ReadPrivateProfileString("System1", "Database", TheIni), TheSystem.ReadPrivateProfileString("System1", "FileDSN", TheIni))
+
+        ShowStep("Save/Read .compcrypt")
+        Dim TheOriginal = Path.Combine(m_Base, "Beispiel.txt")
+        File.WriteAllText(TheOriginal, "Ein Text mit Umlauten: äöü ß " & Now.ToString)
+        TheWeb.Save_ClientFile_CompCrypt_ToWeb(TheOriginal, "ftp://www.vendor.example/RelatingClients/999999/Beispiel.txt.compcrypt")
+        ShowServerFile("RelatingClients/999999/Beispiel.txt.compcrypt")
+        Dim TheCopy = Path.Combine(m_Base, "Zurueck", "Beispiel.txt")
+        TheWeb.Read_ClientFile_Compcrypt_FromWeb("ftp://www.vendor.example/RelatingClients/999999/Beispiel.txt.compcrypt", TheCopy)
+        Console.WriteLine("  zurückgelesen, gleich dem Original: {0}", File.ReadAllBytes(TheCopy).SequenceEqual(File.ReadAllBytes(TheOriginal)))
+
+        ShowStep("SaveActionAndErrorToCurrentAndWeb")
+        TheNet.SaveActionAndErrorToCurrent(New StringBuilder("Aktion vom ersten Lauf"), New StringBuilder("Fehler vom ersten Lauf"))
+        TheWeb.SaveActionAndErrorToWeb()
+        TheNet.SaveActionAndErrorToCurrentAndWeb(New StringBuilder("Aktion vom zweiten Lauf"), New StringBuilder("Fehler vom zweiten Lauf"))
+        Console.WriteLine("  LastActionUpdate.txt: {0}", File.ReadAllText(TheNet.P_VCOF_Net_Update_LastAction_FPN).Replace(vbCrLf, " | ").Trim)
+        ShowServerFile("RelatingClients/999999/LastActionUpdate.compcrypt")
+
+        ShowStep("Decide_Instal_StandardTextPrepare / Decide_Instal_AlreTixKundenUpdateAll / TestIfInstallStartAlreTixUpdateAll")
+        Publish("StandardTextPrepare", "StandardTextPrepare.exe")
+        Publish("GlobalUpdate", "AlreTixKundenUpdateAll.exe")
+        Publish("StartGlobalUpdate", "StartAlreTixKundenUpdateAll.exe")
+        Dim TheInstall As New IxteVex.cls_EMU_Install
+        Console.WriteLine("  Decide_Instal_StandardTextPrepare = {0}", TheInstall.Decide_Instal_StandardTextPrepare())
+        Console.WriteLine("  Decide_Instal_AlreTixKundenUpdateAll = {0}", TheInstall.Decide_Instal_AlreTixKundenUpdateAll())
+        Dim TheAction As New StringBuilder, TheError As New StringBuilder
+        TheInstall.TestIfInstallStartAlreTixUpdateAll(TheAction, TheError)
+        Console.WriteLine("  TestIfInstallStartAlreTixUpdateAll: Fehler: {0}", If(TheError.Length = 0, "keine", TheError.ToString))
+        For Each TheName In {"StandardTextPreparePathName", "GlobalUpdatePathName", "StartGlobalUpdatePathName", "StartGlobalUpdateVersion"}
+            Console.WriteLine("  Einstellung {0} = {1}", TheName, GetSetting("JUMASXP", "AlreTixUpdate", TheName))
+        Next
+
+        ShowStep("WriteAllSystemInfos (letztes Update 01.06.2024) und SollUpdateErfolgen")
+        TheSystem.WriteAllSystemInfos(1, "01.06.2024 10:00:00", Nothing, Nothing)
+        Console.WriteLine("  Update vom Dienst am 01.01.2025 fällig: {0}", TheSystem.SollUpdateErfolgen("01.01.2025", 1))
+        Console.WriteLine("  Update vom Dienst am 01.01.2024 fällig: {0}", TheSystem.SollUpdateErfolgen("01.01.2024", 1))
+
+        ShowStep("CreateDesktopShortcut")
+        Directory.CreateDirectory(Environment.GetFolderPath(Environment.SpecialFolder.Desktop))
+        Console.WriteLine("  angelegt: {0}", TheSystem.CreateDesktopShortcut("AlreTix Beispiel", TheNet.P_VCOF_NET_AppExeStandardTextPrepareExe, "Startet StandardTextPrepare"))
+        Console.WriteLine("  " & File.ReadAllText(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.Desktop), "AlreTix Beispiel.lnk")).Replace(vbCrLf, " | "))
+
+        ShowStep("Übertragung per E-Mail (TransferPerEmail=J)")
+        WritePrivateProfileString("Global", "TransferPerEmail", "J", TheIni)
+        WritePrivateProfileString("Global", "TransferPerEmail_ThisPortNumber", "587", TheIni)
+        WritePrivateProfileString("Global", "TransferPerEmail_UseSSL", "0", TheIni)
+        TheSystem.WriteGlobalSystemInfos16()
+        Console.WriteLine("  SaveForEmail danach={0}, DateForEmail={1}", TheSystem.ReadPrivateProfileString("Global", "SaveForEmail", TheIni), TheSystem.ReadPrivateProfileString("Global", "DateForEmail", TheIni))
+
+        IxteVex.cls_EMU_WebConnection.KillSftpClient()
+        ShowStep("Fertig")
+    End Sub
+
+    Private Sub ShowStep(ByVal TheText As String)
+        Console.WriteLine("== " & TheText)
+    End Sub
+
+    Private Sub ShowServerFile(ByVal TheName As String)
+        Dim TheFile = Path.Combine(m_Server, TheName)
+        Console.WriteLine("  Server: {0} {1}", TheName, If(File.Exists(TheFile), New FileInfo(TheFile).Length & " Bytes", "fehlt"))
+    End Sub
+
+    ''' <summary>
+    ''' The customer's settings and folders: the reports path and two systems, each with its ini
+    ''' and the FileDSN it names; the customer's folder on the server.
+    ''' </summary>
+    Private Sub PrepareCustomer()
+        SaveSetting("JUMASXP", "AlreTixUpdate", "SpecialUpdateSicherungPfad", m_Base)
+        Directory.CreateDirectory(Path.Combine(m_Base, "Berichte"))
+        For i = 1 To 2
+            Dim TheSystemFolder = Directory.CreateDirectory(Path.Combine(m_Base, "System" & i)).FullName
+            Dim TheDsn = Path.Combine(TheSystemFolder, "Kanzlei.dsn")
+            File.WriteAllText(TheDsn, "[ODBC]" & vbCrLf & "DRIVER=SQL Server" & vbCrLf & "SERVER=ServerHost01" & vbCrLf & "Database=Kanzlei" & i & vbCrLf)
+            Dim TheIni = Path.Combine(TheSystemFolder, "JuMaSXP.ini")
+            File.WriteAllText(TheIni, "[Paths]" & vbCrLf & "FileDSN=" & TheDsn & vbCrLf & "Vorlagen=" & Path.Combine(TheSystemFolder, "Vorlagen") & vbCrLf &
+                              "Datenbanken=" & Path.Combine(TheSystemFolder, "DB") & vbCrLf & "Standardtexte=" & Path.Combine(TheSystemFolder, "Texte") & vbCrLf)
+            SaveSetting("JUMASXP", "AlreTixUpdate", "System0" & i & "jxp", TheIni)
+        Next
+        For Each TheFolder In {"RelatingClients/999999", "RelatingClients/999997", "RelatingProgs/StandardTextPrepare", "RelatingProgs/GlobalUpdate", "RelatingProgs/StartGlobalUpdate"}
+            Directory.CreateDirectory(Path.Combine(m_Server, TheFolder))
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Puts a helper program onto the server as the provider does: its file list and each file,
+    ''' compressed and encrypted. The program is a copy of this example (it has a file version).
+    ''' </summary>
+    Private Sub Publish(ByVal TheServerFolder As String, ByVal TheExeName As String)
+        Dim TheWeb As New IxteVex.cls_EMU_WebConnection(True)
+        Dim TheStage = Directory.CreateDirectory(Path.Combine(m_Base, "Provider", TheServerFolder)).FullName
+        File.Copy(Reflection.Assembly.GetExecutingAssembly().Location, Path.Combine(TheStage, TheExeName), True)
+        File.WriteAllText(Path.Combine(TheStage, "Liesmich.txt"), TheExeName & " installiert vom Server")
+        File.WriteAllText(Path.Combine(TheStage, "FileListe.txt"), TheExeName & vbCrLf & "Liesmich.txt" & vbCrLf & "..\ausserhalb.txt" & vbCrLf)
+        For Each TheName In {"FileListe.txt", TheExeName, "Liesmich.txt"}
+            TheWeb.Save_ProviderFile_CompCrypt_ToWeb(Path.Combine(TheStage, TheName), "ftp://www.vendor.example/RelatingProgs/" & TheServerFolder & "/" & TheName & ".compcrypt")
+        Next
+    End Sub
+End Module
