@@ -160,7 +160,7 @@ Public Class cls_EMU_FileSystem
         ' For \\srv\share\a the parts are empty, empty, srv, share, a. Only the first four form
         ' the base compared with RemotePath; the rest are appended to the drive letter below. A
         ' path with fewer than four parts throws here.
-        Dim myUNC_Base As String = Path.Combine(Path.Combine(Path.Combine(myArray(0), myArray(1)), myArray(2)), myArray(3))
+        Dim myUNC_Base As String = "\\" & myArray(2) & "\" & myArray(3)
         Dim myAct_Local As String = ""
         Dim myDriveLetter As String = ""
 

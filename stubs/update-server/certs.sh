@@ -1,9 +1,10 @@
 #!/usr/bin/env bash
 # Makes the test certificate authority and the certificate for update.example that the update
 # server stand-in uses, and adds the authority to the system's and Mono's trusted certificates
-# (update-ca-certificates; ca-certificates-mono syncs Mono's store). Needs root. Once only.
+# (update-ca-certificates; ca-certificates-mono syncs Mono's store). Needs root. Once a machine:
+# the files lie in /var/lib/alretix-test-certs for every checkout.
 set -e
-dir="$(cd "$(dirname "$0")" && pwd)/certs"
+dir=/var/lib/alretix-test-certs
 [ -f "$dir/update.example.crt" ] && [ -f /usr/local/share/ca-certificates/alretix-test-ca.crt ] && exit 0
 mkdir -p "$dir"
 cd "$dir"

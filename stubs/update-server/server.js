@@ -1,7 +1,7 @@
 // Stand-in for the vendor's web server (https://update.example/, http://update.example/ and
 // http://update.vendor.example/; no such server can be had here): serves the files of one
 // folder over HTTPS and HTTP on 127.0.0.1, HTTPS with the test certificate that certs.sh makes
-// for update.example. A missing file answers 404.
+// for update.example (in /var/lib/alretix-test-certs). A missing file answers 404.
 // node server.js FOLDER [HTTPS_PORT] [HTTP_PORT]
 'use strict';
 const https = require('https');
@@ -12,7 +12,7 @@ const path = require('path');
 const root = path.resolve(process.argv[2] || '.');
 const port = Number(process.argv[3] || 443);
 const httpPort = Number(process.argv[4] || 80);
-const certs = path.join(__dirname, 'certs');
+const certs = '/var/lib/alretix-test-certs';
 const options = {
   key: fs.readFileSync(path.join(certs, 'update.example.key')),
   cert: fs.readFileSync(path.join(certs, 'update.example.crt')),

@@ -63,7 +63,7 @@ Friend Class MainFormRun
                         TheDialog.SelectedPath = ThePath
                         CType(FieldOf(TheDialog, "okButton"), Button).PerformClick()
                     End If
-                Case "frm_UpdateMessage", "FormDeinstall"
+                Case "frm_UpdateMessage", "FormDeinstall", "frm_TextMitWait"
                     m_Answered.Add(TheForm)
                     Messages.Add(TheForm.Text)
                     TheForm.BeginInvoke(New MethodInvoker(AddressOf CType(If(TheForm.AcceptButton, TheForm.Controls("Button1")), Button).PerformClick))

@@ -1,0 +1,67 @@
+Imports IxteVex
+Imports Microsoft.Win32
+
+''' <summary>The text, list, INI and path rules that IxteVex's jobs rest on.</summary>
+Public Class IxteVexRuleTests
+
+    <Fact>
+    Public Sub EMSplitKeepsEmptyPartsAndMultiCharacterSeparators()
+        Dim TheParts() As String = Nothing
+        Call New cls_EMU_System().EMSplit("a;;b;", TheParts, ";")
+        Assert.Equal({"a", "", "b", ""}, TheParts)
+        Call New cls_EMU_System().EMSplit("x _$#_ 1.1.2024", TheParts, " _$#_ ")
+        Assert.Equal({"x", "1.1.2024"}, TheParts)
+        Call New cls_EMU_System().EMSplit("ohne", TheParts, ";")
+        Assert.Equal({"ohne"}, TheParts)
+    End Sub
+
+    <Fact>
+    Public Sub ReadPrivateProfileStringFindsSectionAndKeyRegardlessOfCase()
+        Dim TheIni = Path.Combine(Path.GetTempPath(), "alretix-" & Guid.NewGuid.ToString("N") & ".ini")
+        Dim TheSystem As New cls_EMU_System
+        File.WriteAllText(TheIni, "[Eins]" & vbCrLf & " Schluessel = Wert " & vbCrLf & "leer=" & vbCrLf & "[Zwei]" & vbCrLf & "k=2" & vbCrLf)
+        Assert.Equal("Wert", TheSystem.ReadPrivateProfileString("eins", "SCHLUESSEL", TheIni))
+        Assert.Equal("2", TheSystem.ReadPrivateProfileString("Zwei", "k", TheIni))
+        Assert.Equal("", TheSystem.ReadPrivateProfileString("Eins", "k", TheIni))
+        Assert.Equal("", TheSystem.ReadPrivateProfileString("Eins", "leer", TheIni))
+        Assert.Equal("", TheSystem.ReadPrivateProfileString("Eins", "k", TheIni & ".fehlt"))
+    End Sub
+
+    <Fact>
+    Public Sub TheTerminalServerFlagReplacesTheWorkstationsValueInPlace()
+        Dim TheIni = Path.Combine(Path.GetTempPath(), "alretix-" & Guid.NewGuid.ToString("N") & ".ini")
+        Dim TheSystem As New cls_EMU_System
+        TheSystem.WritePCInfosIsTerminalServer(TheIni)
+        Dim TheLines = File.ReadAllLines(TheIni)
+        Assert.Equal("[Arbeitsplatz" & TheSystem.GetLocalMacAddress() & "]", TheLines(0))
+        Assert.Equal({"USER=" & Environment.UserName, "PC=" & Environment.MachineName, "IstTerminalServerGekoppelt=J"}, TheLines.Skip(1).Take(3))
+        Assert.Equal(1, TheLines.Count(Function(l) l.StartsWith("IstTerminalServerGekoppelt")))
+    End Sub
+
+    <Fact>
+    Public Sub NegativListeGivesOneLinePerEntryAndAPlaceholderForNone()
+        Dim TheList = Path.Combine(Path.GetTempPath(), "alretix-" & Guid.NewGuid.ToString("N") & ".txt")
+        Dim TheNet As New cls_EMU_NetConnection
+        Assert.Equal({"NIX"}, TheNet.Get_NegativListe(TheList))
+        File.WriteAllText(TheList, "")
+        Assert.Equal({"Nix"}, TheNet.Get_NegativListe(TheList))
+        File.WriteAllText(TheList, "a.dll" & vbCrLf & vbCrLf & "b.dll" & vbLf & "c.dll")
+        Assert.Equal({"a.dll", "b.dll", "c.dll"}, TheNet.Get_NegativListe(TheList))
+    End Sub
+
+    <Fact>
+    Public Sub GetLocalPathUsesTheDriveMappingOfTheUser()
+        Registry.CurrentUser.DeleteSubKeyTree("Network", False)
+        Using TheDrive = Registry.CurrentUser.CreateSubKey("Network\Z")
+            TheDrive.SetValue("RemotePath", "\\SERVER\Daten")
+        End Using
+        Dim TheFiles As New cls_EMU_FileSystem
+        Try
+            Assert.Equal(Path.Combine(Path.Combine("Z:", "Kunden"), "a.txt"), TheFiles.GetLocalPath("\\server\daten\Kunden\a.txt"), ignoreCase:=True)
+            Assert.Equal("\\andere\freigabe\a.txt", TheFiles.GetLocalPath("\\andere\freigabe\a.txt"))
+            Assert.Equal("/lokal/a.txt", TheFiles.GetLocalPath("/lokal/a.txt"))
+        Finally
+            Registry.CurrentUser.DeleteSubKeyTree("Network", False)
+        End Try
+    End Sub
+End Class

@@ -1,0 +1,38 @@
+Imports System.Diagnostics
+
+''' <summary>
+''' The SFTP, web and mail server stand-ins (stubs/) on one new folder: Server is what SFTP and the
+''' web server serve, Mails where the mail server stores. Dispose stops them.
+''' </summary>
+Public Class StandInServers
+    Implements IDisposable
+
+    Public ReadOnly Root As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "alretix-servers-" & Guid.NewGuid.ToString("N"))).FullName
+    Public ReadOnly Server As String = Directory.CreateDirectory(Path.Combine(Root, "Server")).FullName
+    Public ReadOnly Mails As String = Directory.CreateDirectory(Path.Combine(Root, "Mails")).FullName
+    Private ReadOnly m_Servers As New List(Of Process)
+
+    Public Sub New()
+        Dim TheRepo = New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
+        While Not File.Exists(Path.Combine(TheRepo.FullName, "AlreTix.slnx"))
+            TheRepo = TheRepo.Parent
+        End While
+        Start(Path.Combine(TheRepo.FullName, "stubs", "sftp-server", "server.js"), Server, "22")
+        Start(Path.Combine(TheRepo.FullName, "stubs", "update-server", "server.js"), Server, "443 80")
+        Start(Path.Combine(TheRepo.FullName, "stubs", "smtp-server", "server.js"), Mails, "587")
+    End Sub
+
+    Private Sub Start(ByVal TheScript As String, ByVal TheFolder As String, ByVal ThePorts As String)
+        Dim TheServer = Process.Start(New ProcessStartInfo("node", """" & TheScript & """ """ & TheFolder & """ " & ThePorts) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        m_Servers.Add(TheServer)
+        Assert.Contains(" server on ", TheServer.StandardOutput.ReadLine())
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        IxteVex.cls_EMU_WebConnection.KillSftpClient()
+        For Each TheServer In m_Servers
+            TheServer.Kill()
+            TheServer.WaitForExit()
+        Next
+    End Sub
+End Class
