@@ -746,7 +746,7 @@ Public Class cls_EMU_WebConnection
             '----------------------------------------------
             For Each m_Kunde As String In My.Computer.FileSystem.GetDirectories(m_EmUpdateService.P_CPOF_Service_FP)
 
-                Dim m_KundeDir As String = m_Kunde.Split("\"c)(m_Kunde.Split("\"c).GetUpperBound(0))
+                Dim m_KundeDir As String = Path.GetFileName(m_Kunde)
 
                 '--Extrakt aus m_KundeDir
                 If InStr(m_KundeDir, "_") = 0 Then

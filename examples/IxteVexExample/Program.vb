@@ -1,6 +1,6 @@
 ''' <summary>
-''' IxteVex's jobs one after the other, on settings and folders made here, against the SFTP, web
-''' and mail server stand-ins (started by .ci/example-ixtevex.sh):
+''' IxteVex's jobs one after the other, on settings and folders made here, against the SFTP, FTP,
+''' web and mail server stand-ins (started by .ci/example-ixtevex.sh):
 ''' IxteVexExample BASEFOLDER SERVERFOLDER
 ''' BASEFOLDER holds the customer's side (settings' paths, reports, installed programs);
 ''' SERVERFOLDER is the folder that the SFTP and web stand-ins serve.
@@ -53,7 +53,7 @@ Module Program
         TheNet.SaveActionAndErrorToCurrent(New StringBuilder("Aktion vom ersten Lauf"), New StringBuilder("Fehler vom ersten Lauf"))
         TheWeb.SaveActionAndErrorToWeb()
         TheNet.SaveActionAndErrorToCurrentAndWeb(New StringBuilder("Aktion vom zweiten Lauf"), New StringBuilder("Fehler vom zweiten Lauf"))
-        Console.WriteLine("  LastActionUpdate.txt: {0}", File.ReadAllText(TheNet.P_VCOF_Net_Update_LastAction_FPN).Replace(vbCrLf, " | ").Trim)
+        Console.WriteLine("  LastActionUpdate.txt: {0}", File.ReadAllText(TheNet.P_VCOF_Net_Update_LastAction_FPN).Replace(Environment.NewLine, " | ").Trim)
         ShowServerFile("RelatingClients/999999/LastActionUpdate.compcrypt")
 
         ShowStep("Decide_Instal_StandardTextPrepare / Decide_Instal_AlreTixKundenUpdateAll / TestIfInstallStartAlreTixUpdateAll")
@@ -78,7 +78,15 @@ Module Program
         ShowStep("CreateDesktopShortcut")
         Directory.CreateDirectory(Environment.GetFolderPath(Environment.SpecialFolder.Desktop))
         Console.WriteLine("  angelegt: {0}", TheSystem.CreateDesktopShortcut("AlreTix Beispiel", TheNet.P_VCOF_NET_AppExeStandardTextPrepareExe, "Startet StandardTextPrepare"))
-        Console.WriteLine("  " & File.ReadAllText(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.Desktop), "AlreTix Beispiel.lnk")).Replace(vbCrLf, " | "))
+        Console.WriteLine("  " & File.ReadAllText(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.Desktop), "AlreTix Beispiel.lnk")).Replace(Environment.NewLine, " | "))
+
+        ShowStep("ProviderCopyDataFromWeb und AllKundenIds (Freigabe \\192.168.1.10\develop als Ordner /192.168.1.10/develop)")
+        Dim TheWorkbook = ProviderReport()
+        Console.WriteLine("  Arbeitsmappe: {0}", TheWorkbook)
+        For Each TheRow In XDocument.Load(TheWorkbook).Descendants().Where(Function(e) e.Name.LocalName = "Row")
+            Console.WriteLine("  Zeile {0}: {1}", TheRow.Attributes().First().Value, String.Join(" | ", TheRow.Elements().Select(Function(c) c.Value & If(c.Attributes().Count > 1, " [" & c.Attributes().Last().Value & "]", ""))))
+        Next
+        Console.WriteLine("  Dienst1 B2_Error2: {0}", GetSetting("Jumasxp", "Dienst1", "B2_Error2").Split(ControlChars.Lf)(0))
 
         ShowStep("Übertragung per E-Mail (TransferPerEmail=J)")
         WritePrivateProfileString("Global", "TransferPerEmail", "J", TheIni)
@@ -120,6 +128,38 @@ Module Program
             Directory.CreateDirectory(Path.Combine(m_Server, TheFolder))
         Next
     End Sub
+
+    ''' <summary>
+    ''' The provider's report: the share's Service folder with Service.ini, the template workbook
+    ''' and a folder per customer: this example's customer (999999) and a second one whose report
+    ''' (uploaded here as that customer would) shows a late update and a late night backup.
+    ''' Returns the saved workbook.
+    ''' </summary>
+    Private Function ProviderReport() As String
+        Dim TheService = "/192.168.1.10/develop/Develop_AlreTix/Update/Current/Service"
+        Directory.CreateDirectory(Path.Combine(TheService, "ServiceBacks", "Service_bearbeitet"))
+        If Not Directory.Exists("/192.168.1.10/Develop") Then Process.Start("ln", "-s develop /192.168.1.10/Develop").WaitForExit()
+        File.WriteAllText(Path.Combine(TheService, "ServiceBacks", "Muster_ServiceBackLast.xlsx"), "Vorlage")
+        Dim TheServiceDate = Now.AddDays(-2).ToString("dd.MM.yyyy HH:mm:ss")
+        File.WriteAllText(Path.Combine(TheService, "Service.ini"), "[Service]" & vbCrLf & "LastUpdate=" & TheServiceDate & vbCrLf & "LastUpdateAp=" & TheServiceDate & vbCrLf)
+        Directory.CreateDirectory(Path.Combine(TheService, "999999_Beispielkanzlei"))
+        Directory.CreateDirectory(Path.Combine(TheService, "888888_Spaetkanzlei"))
+        Directory.CreateDirectory(Path.Combine(m_Server, "RelatingClients", "888888"))
+        Dim TheLate = Now.AddDays(-3).ToString("dd.MM.yyyy HH:mm:ss")
+        Dim TheReport = Path.Combine(m_Base, "888888.ini")
+        File.WriteAllText(TheReport, "[Global]" & vbCrLf & "UpdateTyp=0" & vbCrLf & "SaveTyp=0" & vbCrLf & "[System1]" & vbCrLf & "Kundennummer=888888" & vbCrLf & "PfadDefinition=x" & vbCrLf &
+                          "LastTryUpdate=" & Now.ToString("dd.MM.yyyy HH:mm:ss") & vbCrLf & "LastPositivUpdate=" & TheLate & vbCrLf & "LastPositivSicherungNacht=" & TheLate & vbCrLf)
+        Dim TheClient As New IxteVex.cls_EMU_WebConnection(False)
+        TheClient.Save_ClientFile_CompCrypt_ToWeb(TheReport, "ftp://www.vendor.example/RelatingClients/888888/Info.compcrypt")
+        File.WriteAllText(TheReport, "Update der Nacht mit Fehlern abgebrochen")
+        TheClient.Save_ClientFile_CompCrypt_ToWeb(TheReport, "ftp://www.vendor.example/RelatingClients/888888/LastActionUpdate.compcrypt")
+        TheClient.Save_ClientFile_CompCrypt_ToWeb(TheReport, "ftp://www.vendor.example/RelatingClients/888888/LastErrorUpdate.compcrypt")
+
+        Dim TheProvider As New IxteVex.cls_EMU_WebConnection(True)
+        TheProvider.ProviderCopyDataFromWeb(Nothing)
+        TheProvider.AllKundenIds()
+        Return Directory.GetFiles(Path.Combine(TheService, "ServiceBacks", "Service_bearbeitet")).OrderBy(Function(f) File.GetLastWriteTime(f)).Last
+    End Function
 
     ''' <summary>
     ''' Puts a helper program onto the server as the provider does: its file list and each file,

@@ -1,8 +1,9 @@
 Imports System.Diagnostics
 
 ''' <summary>
-''' The SFTP, web and mail server stand-ins (stubs/) on one new folder: Server is what SFTP and the
-''' web server serve, Mails where the mail server stores. Dispose stops them.
+''' The SFTP, FTP, web and mail server stand-ins (stubs/) on one new folder: Server is what SFTP,
+''' FTP and the web server serve, Mails where the mail server stores. The FTP login's folder
+''' VendorData/JuMaSXP/UpdateAll is the SFTP login's root (a link). Dispose stops them.
 ''' </summary>
 Public Class StandInServers
     Implements IDisposable
@@ -17,7 +18,10 @@ Public Class StandInServers
         While Not File.Exists(Path.Combine(TheRepo.FullName, "AlreTix.slnx"))
             TheRepo = TheRepo.Parent
         End While
+        Directory.CreateDirectory(Path.Combine(Server, "VendorData", "JuMaSXP"))
+        Process.Start("ln", "-s """ & Server & """ """ & Path.Combine(Server, "VendorData", "JuMaSXP", "UpdateAll") & """").WaitForExit()
         Start(Path.Combine(TheRepo.FullName, "stubs", "sftp-server", "server.js"), Server, "22")
+        Start(Path.Combine(TheRepo.FullName, "stubs", "ftp-server", "server.js"), Server, "21")
         Start(Path.Combine(TheRepo.FullName, "stubs", "update-server", "server.js"), Server, "443 80")
         Start(Path.Combine(TheRepo.FullName, "stubs", "smtp-server", "server.js"), Mails, "587")
     End Sub
