@@ -50,6 +50,21 @@ Public Class IxteVexRuleTests
     End Sub
 
     <Fact>
+    Public Sub WhenTheUploadUnderTheCustomerNumberFailsTheReportGoesTo999997()
+        cls_EMU_WebConnection.KillSftpClient()
+        Using TheServers As New StandInServers(False)
+            Dim TheBase = Directory.CreateDirectory(Path.Combine(TheServers.Root, "Kunde", "Berichte")).Parent.FullName
+            SaveSetting("JUMASXP", "AlreTixUpdate", "SpecialUpdateSicherungPfad", TheBase)
+            File.WriteAllText(Path.Combine(TheBase, "Berichte", "AlreTixKundenUpdateAll.ini"), "[Global]" & vbCrLf & "SaveForEmail=0" & vbCrLf)
+            Directory.CreateDirectory(Path.Combine(TheServers.Server, "RelatingClients", "999997"))
+            Dim TheRun As New MainFormRun
+            TheRun.Run(Sub() Call New cls_EMU_System().WriteAllSystemInfos_WriteToWeb(), 120)
+            Assert.True(File.Exists(Path.Combine(TheServers.Server, "RelatingClients", "999997", "Info.compcrypt")))
+            Assert.False(Directory.Exists(Path.Combine(TheServers.Server, "RelatingClients", "999999")))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub GetLocalPathUsesTheDriveMappingOfTheUser()
         Registry.CurrentUser.DeleteSubKeyTree("Network", False)
         Using TheDrive = Registry.CurrentUser.CreateSubKey("Network\Z")

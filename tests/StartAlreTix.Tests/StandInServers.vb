@@ -14,13 +14,18 @@ Public Class StandInServers
     Private ReadOnly m_Servers As New List(Of Process)
 
     Public Sub New()
+        Me.New(True)
+    End Sub
+
+    ''' <summary>TheWithSftp False: the SFTP server stays down.</summary>
+    Friend Sub New(ByVal TheWithSftp As Boolean)
         Dim TheRepo = New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
         While Not File.Exists(Path.Combine(TheRepo.FullName, "AlreTix.slnx"))
             TheRepo = TheRepo.Parent
         End While
         Directory.CreateDirectory(Path.Combine(Server, "VendorData", "JuMaSXP"))
         Process.Start("ln", "-s """ & Server & """ """ & Path.Combine(Server, "VendorData", "JuMaSXP", "UpdateAll") & """").WaitForExit()
-        Start(Path.Combine(TheRepo.FullName, "stubs", "sftp-server", "server.js"), Server, "22")
+        If TheWithSftp Then Start(Path.Combine(TheRepo.FullName, "stubs", "sftp-server", "server.js"), Server, "22")
         Start(Path.Combine(TheRepo.FullName, "stubs", "ftp-server", "server.js"), Server, "21")
         Start(Path.Combine(TheRepo.FullName, "stubs", "update-server", "server.js"), Server, "443 80")
         Start(Path.Combine(TheRepo.FullName, "stubs", "smtp-server", "server.js"), Mails, "587")
