@@ -84,7 +84,7 @@ Module Program
         Dim TheWorkbook = ProviderReport()
         Console.WriteLine("  Arbeitsmappe: {0}", TheWorkbook)
         For Each TheRow In XDocument.Load(TheWorkbook).Descendants().Where(Function(e) e.Name.LocalName = "Row")
-            Console.WriteLine("  Zeile {0}: {1}", TheRow.Attributes().First().Value, String.Join(" | ", TheRow.Elements().Select(Function(c) c.Value & If(c.Attributes().Count > 1, " [" & c.Attributes().Last().Value & "]", ""))))
+            Console.WriteLine("  Zeile {0}: {1}", TheRow.Attributes().First().Value, String.Join(" | ", TheRow.Elements().Select(Function(c) c.Value & If(c.Attributes().Count > 1, " [" & Colour(c.Attributes().Last().Value) & "]", ""))))
         Next
         Console.WriteLine("  Dienst1 B2_Error2: {0}", GetSetting("Jumasxp", "Dienst1", "B2_Error2").Split(ControlChars.Lf)(0))
 
@@ -131,35 +131,58 @@ Module Program
 
     ''' <summary>
     ''' The provider's report: the share's Service folder with Service.ini, the template workbook
-    ''' and a folder per customer: this example's customer (999999) and a second one whose report
-    ''' (uploaded here as that customer would) shows a late update and a late night backup.
-    ''' Returns the saved workbook.
+    ''' and a folder per customer, and each customer's reports on the server, uploaded here as the
+    ''' customer would: 777777 up to date; 888888 with a workstation whose update failed (system 1)
+    ''' and a late update and night backup (system 2). Returns the saved workbook.
     ''' </summary>
     Private Function ProviderReport() As String
         Dim TheService = "/192.168.1.10/develop/Develop_AlreTix/Update/Current/Service"
         Directory.CreateDirectory(Path.Combine(TheService, "ServiceBacks", "Service_bearbeitet"))
         If Not Directory.Exists("/192.168.1.10/Develop") Then Process.Start("ln", "-s develop /192.168.1.10/Develop").WaitForExit()
         File.WriteAllText(Path.Combine(TheService, "ServiceBacks", "Muster_ServiceBackLast.xlsx"), "Vorlage")
-        Dim TheServiceDate = Now.AddDays(-2).ToString("dd.MM.yyyy HH:mm:ss")
-        File.WriteAllText(Path.Combine(TheService, "Service.ini"), "[Service]" & vbCrLf & "LastUpdate=" & TheServiceDate & vbCrLf & "LastUpdateAp=" & TheServiceDate & vbCrLf)
-        Directory.CreateDirectory(Path.Combine(TheService, "999999_Beispielkanzlei"))
-        Directory.CreateDirectory(Path.Combine(TheService, "888888_Spaetkanzlei"))
-        Directory.CreateDirectory(Path.Combine(m_Server, "RelatingClients", "888888"))
-        Dim TheLate = Now.AddDays(-3).ToString("dd.MM.yyyy HH:mm:ss")
-        Dim TheReport = Path.Combine(m_Base, "888888.ini")
-        File.WriteAllText(TheReport, "[Global]" & vbCrLf & "UpdateTyp=0" & vbCrLf & "SaveTyp=0" & vbCrLf & "[System1]" & vbCrLf & "Kundennummer=888888" & vbCrLf & "PfadDefinition=x" & vbCrLf &
-                          "LastTryUpdate=" & Now.ToString("dd.MM.yyyy HH:mm:ss") & vbCrLf & "LastPositivUpdate=" & TheLate & vbCrLf & "LastPositivSicherungNacht=" & TheLate & vbCrLf)
-        Dim TheClient As New IxteVex.cls_EMU_WebConnection(False)
-        TheClient.Save_ClientFile_CompCrypt_ToWeb(TheReport, "ftp://www.vendor.example/RelatingClients/888888/Info.compcrypt")
-        File.WriteAllText(TheReport, "Update der Nacht mit Fehlern abgebrochen")
-        TheClient.Save_ClientFile_CompCrypt_ToWeb(TheReport, "ftp://www.vendor.example/RelatingClients/888888/LastActionUpdate.compcrypt")
-        TheClient.Save_ClientFile_CompCrypt_ToWeb(TheReport, "ftp://www.vendor.example/RelatingClients/888888/LastErrorUpdate.compcrypt")
+        File.WriteAllText(Path.Combine(TheService, "Service.ini"), "[Service]" & vbCrLf & "LastUpdate=" & Hours(-48) & vbCrLf & "LastUpdateAp=" & Hours(-48) & vbCrLf)
+        Dim TheGlobal = "[Global]" & vbCrLf & "UpdateTyp=0" & vbCrLf & "SaveTyp=0" & vbCrLf
+        UploadCustomer("777777", TheGlobal & ReportSystem(1, -1, 0) & ReportWorkstation("001122334455", -0.5))
+        UploadCustomer("888888", TheGlobal & ReportSystem(1, -1, 0) & ReportSystem(2, -72, -72) & ReportWorkstation("66778899AABB", -120))
 
         Dim TheProvider As New IxteVex.cls_EMU_WebConnection(True)
         TheProvider.ProviderCopyDataFromWeb(Nothing)
         TheProvider.AllKundenIds()
         Return Directory.GetFiles(Path.Combine(TheService, "ServiceBacks", "Service_bearbeitet")).OrderBy(Function(f) File.GetLastWriteTime(f)).Last
     End Function
+
+    Private Function Colour(ByVal TheStyle As String) As String
+        Select Case TheStyle
+            Case "c255" : Return "rot"
+            Case "c65535" : Return "gelb"
+            Case "c5287936" : Return "grün"
+        End Select
+        Return TheStyle
+    End Function
+
+    Private Function Hours(ByVal TheHours As Double) As String
+        Return Now.AddHours(TheHours).ToString("dd.MM.yyyy HH:mm:ss")
+    End Function
+
+    Private Function ReportSystem(ByVal TheNo As Integer, ByVal TheLastPositiv As Double, ByVal TheNacht As Double) As String
+        Return "[System" & TheNo & "]" & vbCrLf & "Kundennummer=K" & TheNo & vbCrLf & "PfadDefinition=x" & vbCrLf & "LastTryUpdate=" & Hours(-1) & vbCrLf &
+               "LastPositivUpdate=" & Hours(TheLastPositiv) & vbCrLf & "LastPositivSicherungNacht=" & Hours(TheNacht) & vbCrLf & "LastPositivSicherungMittag=" & Hours(-1) & vbCrLf
+    End Function
+
+    Private Function ReportWorkstation(ByVal TheMac As String, ByVal TheLastPositiv As Double) As String
+        Return "[Arbeitsplatz" & TheMac & "]" & vbCrLf & "USER=anna" & vbCrLf & "PC=PC-" & TheMac & vbCrLf & "LastTryUpdate=" & Hours(-0.5) & vbCrLf & "LastPositivUpdate=" & Hours(TheLastPositiv) & vbCrLf
+    End Function
+
+    Private Sub UploadCustomer(ByVal TheNumber As String, ByVal TheInfo As String)
+        Directory.CreateDirectory(Path.Combine("/192.168.1.10/develop/Develop_AlreTix/Update/Current/Service", TheNumber & "_Kanzlei"))
+        Directory.CreateDirectory(Path.Combine(m_Server, "RelatingClients", TheNumber))
+        Dim TheClient As New IxteVex.cls_EMU_WebConnection(False)
+        For Each TheReport In {"Info", "LastActionUpdate", "LastErrorUpdate"}
+            Dim TheFile = Path.Combine(m_Base, TheNumber & TheReport & ".txt")
+            File.WriteAllText(TheFile, If(TheReport = "Info", TheInfo, If(TheReport = "LastActionUpdate", "Update und Sicherung ohne Auffälligkeiten durchgeführt", "")))
+            TheClient.Save_ClientFile_CompCrypt_ToWeb(TheFile, "ftp://www.vendor.example/RelatingClients/" & TheNumber & "/" & TheReport & ".compcrypt")
+        Next
+    End Sub
 
     ''' <summary>
     ''' Puts a helper program onto the server as the provider does: its file list and each file,
