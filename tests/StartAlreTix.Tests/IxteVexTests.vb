@@ -16,10 +16,7 @@ Public Class IxteVexTests
 
     Public Sub New(ByVal TheServers As StandInServers)
         m_Servers = TheServers
-        Try
-            DeleteSetting("JUMASXP")
-        Catch ex As Exception
-        End Try
+        Workstation.ClearSettings()
         SaveSetting("JUMASXP", "AlreTixUpdate", "SpecialUpdateSicherungPfad", m_Base)
         Directory.CreateDirectory(Path.Combine(m_Base, "Berichte"))
         For Each TheFolder In {"RelatingClients/999999", "RelatingProgs/StandardTextPrepare"}

@@ -16,10 +16,7 @@ Public Class ProviderReportTests
 
     Public Sub New(ByVal TheServers As StandInServers)
         m_Servers = TheServers
-        Try
-            DeleteSetting("JUMASXP")
-        Catch ex As Exception
-        End Try
+        Global.StartAlreTix.Tests.Workstation.ClearSettings()
         If Directory.Exists("/192.168.1.10") Then Directory.Delete("/192.168.1.10", True)
         Directory.CreateDirectory(Path.Combine(c_Service, "ServiceBacks", "Service_bearbeitet"))
         Process.Start("ln", "-s develop /192.168.1.10/Develop").WaitForExit()

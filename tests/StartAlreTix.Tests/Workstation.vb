@@ -11,10 +11,7 @@ Friend Class Workstation
     Public Shared ReadOnly FileDate As New Date(2024, 3, 1, 10, 30, 0)
 
     Public Sub New(Optional ByVal TheWithSettings As Boolean = True)
-        Try
-            DeleteSetting("JUMASXP")
-        Catch ex As Exception
-        End Try
+        ClearSettings()
         Environment.SetEnvironmentVariable("STUB_LOG_DIR", Root)
         ' The program traces to C:\tmp: a folder C:/tmp in the working folder stands in for it.
         Directory.CreateDirectory(Path.Combine(Environment.CurrentDirectory, "C:", "tmp"))
@@ -25,6 +22,14 @@ Friend Class Workstation
             SaveSetting("JUMASXP", "PfadDefinition", "APUpdateUpdateServerPath", Update)
             SaveSetting("JUMASXP", "PfadDefinition", "APUpdateBerichteServerPath", Berichte)
         End If
+    End Sub
+
+    ''' <summary>Removes all the program's settings (JUMASXP) from the registry.</summary>
+    Public Shared Sub ClearSettings()
+        Try
+            DeleteSetting("JUMASXP")
+        Catch ex As Exception
+        End Try
     End Sub
 
     ''' <summary>
