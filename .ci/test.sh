@@ -3,7 +3,6 @@
 # Ends with the line "N passed, N failed".
 set -u
 cd "$(dirname "$0")/.."
-ROOT=$(pwd)
 
 bash .ci/install.sh || exit 1
 source .ci/env.sh

@@ -4,7 +4,7 @@ Imports System.Reflection
 
 ''' <summary>
 ''' The self-update of ModuleMain (GetOnlineversionInfos, then CheckMyUpdate, as Main calls them;
-''' Main ends the process when CheckMyUpdate gives True) against the update server stand-in.
+''' Main ends the process when CheckMyUpdate gives True) against the web server stand-in.
 ''' </summary>
 Public Class SelfUpdateTests
 
@@ -40,10 +40,11 @@ Public Class SelfUpdateTests
 
     <Fact>
     Public Sub ANewerVersionIsDownloadedAnnouncedAndHandedToTheUpdater()
-        Using TheServer As New UpdateServer
-            File.WriteAllText(Path.Combine(TheServer.Folder, "VersionInfo.txt"), "StartAlretix:9.0.0.0" & vbLf)
-            WriteUpdater(TheServer.Folder)
-            WriteZip(Path.Combine(TheServer.Folder, "StartAlretix9.0.0.0.zip"), "Start AlreTix.exe", NewProgram)
+        Using TheServers As New StandInServers
+            Dim TheFolder = Directory.CreateDirectory(Path.Combine(TheServers.Server, "StartAlretix")).FullName
+            File.WriteAllText(Path.Combine(TheFolder, "VersionInfo.txt"), "StartAlretix:9.0.0.0" & vbLf)
+            WriteUpdater(TheFolder)
+            WriteZip(Path.Combine(TheFolder, "StartAlretix9.0.0.0.zip"), "Start AlreTix.exe", NewProgram)
             Dim TheRun As New MainFormRun
             Assert.True(CheckMyUpdate(TheRun))
             Assert.Equal({"Es gibt eine neue Version des AlreTix Net Start und Update Programms"}, TheRun.Messages)
@@ -54,9 +55,10 @@ Public Class SelfUpdateTests
 
     <Fact>
     Public Sub TheSameVersionGoesOnToTheStartWindow()
-        Using TheServer As New UpdateServer
-            File.WriteAllText(Path.Combine(TheServer.Folder, "VersionInfo.txt"), "StartAlretix:1.0.0.0" & vbLf)
-            WriteUpdater(TheServer.Folder)
+        Using TheServers As New StandInServers
+            Dim TheFolder = Directory.CreateDirectory(Path.Combine(TheServers.Server, "StartAlretix")).FullName
+            File.WriteAllText(Path.Combine(TheFolder, "VersionInfo.txt"), "StartAlretix:1.0.0.0" & vbLf)
+            WriteUpdater(TheFolder)
             Dim TheRun As New MainFormRun
             Assert.False(CheckMyUpdate(TheRun))
             Assert.Empty(TheRun.Messages)
@@ -78,9 +80,10 @@ Public Class SelfUpdateTests
     Public Sub AMissingVersionZipIsTakenFromTheSoftwareAppFolder()
         Directory.CreateDirectory(m_Station.SoftwareApp)
         WriteZip(Path.Combine(m_Station.SoftwareApp, "StartAlretix.zip"), "Start AlreTix.exe", NewProgram)
-        Using TheServer As New UpdateServer
-            File.WriteAllText(Path.Combine(TheServer.Folder, "VersionInfo.txt"), "StartAlretix:9.0.0.0" & vbLf)
-            WriteUpdater(TheServer.Folder)
+        Using TheServers As New StandInServers
+            Dim TheFolder = Directory.CreateDirectory(Path.Combine(TheServers.Server, "StartAlretix")).FullName
+            File.WriteAllText(Path.Combine(TheFolder, "VersionInfo.txt"), "StartAlretix:9.0.0.0" & vbLf)
+            WriteUpdater(TheFolder)
             Assert.True(CheckMyUpdate(New MainFormRun))
         End Using
         Assert.Equal(NewProgram, File.ReadAllBytes(Path.Combine(m_AppFolder & "Temp", "Start AlreTix.exe")))
