@@ -19,3 +19,9 @@ export LD_LIBRARY_PATH="$ROOT_DIR/stubs/kernel32/bin${LD_LIBRARY_PATH:+:$LD_LIBR
 # Windows programs the code starts by name (regsvr32.exe, rundll32.exe, ...) and the shell
 # handler that runs the .bat files it writes.
 export PATH="$ROOT_DIR/stubs/bin:$PATH"
+# PostgreSQL for the SQL Server stand-in (stubs/sql-server), with a login for this user.
+if ! pg_lsclusters -h 2>/dev/null | grep -q online; then
+  pg_lsclusters -h | head -n1 | while read -r version cluster rest; do pg_ctlcluster "$version" "$cluster" start; done
+fi
+runuser -u postgres -- psql -tAc "select 1 from pg_roles where rolname = '$(id -un)'" | grep -q 1 || \
+  runuser -u postgres -- createuser --superuser "$(id -un)"

@@ -15,8 +15,11 @@ fi
 command -v npm >/dev/null 2>&1 || DEBIAN_FRONTEND=noninteractive apt-get install -y -qq nodejs npm >/dev/null
 # The program is written for German workstations: the de_DE.UTF-8 locale (.ci/env.sh sets it).
 locale -a 2>/dev/null | grep -q '^de_DE.utf8$' || { sed -i 's/^# *de_DE.UTF-8/de_DE.UTF-8/' /etc/locale.gen; locale-gen >/dev/null; }
+# PostgreSQL, which the SQL Server stand-in (stubs/sql-server) hands the SQL work to.
+command -v pg_ctlcluster >/dev/null 2>&1 && ls /usr/lib/postgresql/*/bin/postgres >/dev/null 2>&1 || \
+  DEBIAN_FRONTEND=noninteractive apt-get install -y -qq postgresql >/dev/null
 # The server stand-ins' npm packages (stubs/package.json).
-[ -d stubs/node_modules/ssh2 ] && [ -d stubs/node_modules/smtp-server ] && [ -d stubs/node_modules/ftp-srv ] || (cd stubs && npm ci --no-audit --no-fund >/dev/null 2>&1)
+[ -d stubs/node_modules/ssh2 ] && [ -d stubs/node_modules/smtp-server ] && [ -d stubs/node_modules/ftp-srv ] && [ -d stubs/node_modules/pg ] || (cd stubs && npm ci --no-audit --no-fund >/dev/null 2>&1)
 bash stubs/update-server/certs.sh
 grep -q " update.example" /etc/hosts || \
   echo "127.0.0.1 update.example ftp.vendor.example www.vendor.example update.vendor.example www.updates.example smtp.1und1.de ServerHost01 ServerMain01" >> /etc/hosts

@@ -6,7 +6,7 @@ Imports System.Data.SqlClient
 Public Class cls_EMU_SystemDB
     Public ReadOnly Property IP1_Provider As String
         Get
-            Return "192.168.1.10"
+            Return GetSetting("JUMASXP", "AlreTixUpdate", "ProviderServer", "192.168.1.10")
         End Get
     End Property
     Public ReadOnly Property CatalogName1_Provider As String
@@ -211,7 +211,7 @@ Public Class cls_EMU_SystemDB
     Public Sub CreateConnectionProvider()
         Try
             Dim MyNETConn As New cls_EMU_NetConnection
-            CreateConnection("192.168.1.10", CatalogName1_Provider, MyNETConn.P_CAOF_CurrentUserId1, MyNETConn.P_CAOF_CurrentUserPW1, 1)
+            CreateConnection(IP1_Provider, CatalogName1_Provider, MyNETConn.P_CAOF_CurrentUserId1, MyNETConn.P_CAOF_CurrentUserPW1, 1)
         Catch ex As Exception
             Throw
         End Try

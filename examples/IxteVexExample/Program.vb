@@ -1,6 +1,6 @@
 ''' <summary>
-''' IxteVex's jobs one after the other, on settings and folders made here, against the SFTP, FTP,
-''' web and mail server stand-ins (started by .ci/example-ixtevex.sh):
+''' IxteVex's jobs one after the other, on settings, folders and a database made here, against the
+''' SFTP, FTP, web, mail and SQL Server stand-ins (started by .ci/example-ixtevex.sh):
 ''' IxteVexExample BASEFOLDER SERVERFOLDER
 ''' BASEFOLDER holds the customer's side (settings' paths, reports, installed programs);
 ''' SERVERFOLDER is the folder that the SFTP and web stand-ins serve.
@@ -12,12 +12,15 @@ Module Program
 
     Private m_Base As String
     Private m_Server As String
+    ''' <summary>The customer number that the customer's database Kanzlei1 holds.</summary>
+    Private Const c_Kunde As String = "4711"
 
     <STAThread>
     Sub Main(ByVal TheArgs() As String)
         m_Base = Directory.CreateDirectory(TheArgs(0)).FullName
         m_Server = Directory.CreateDirectory(TheArgs(1)).FullName
         PrepareCustomer()
+        PrepareDatabase()
 
         Dim TheSystem As New IxteVex.cls_EMU_System
         Dim TheNet As New IxteVex.cls_EMU_NetConnection
@@ -31,10 +34,14 @@ Module Program
             Console.WriteLine("  System{0}: Datenbank {1} auf Server {2}", i, TheDB.CatalogName(i), TheDB.ServerName(i))
         Next
 
+        ShowStep("CreateConnectionClient (System1) und KundeNummer aus SP_KA11_P1_Kanzlei_LD")
+        TheDB.CreateConnectionClient(TheDB.ServerName(1), TheDB.CatalogName(1), 1)
+        Console.WriteLine("  KundeNummer(1) = {0}", TheSystem.KundeNummer(1))
+
         ShowStep("WriteAllGlobalSystemInfos (Kundennummer aus der Datenbank, sonst 999999)")
         TheSystem.WriteAllGlobalSystemInfos()
         Console.WriteLine("  Hauptkundennummer={0}, SaveForEmail={1}", TheSystem.ReadPrivateProfileString("Global", "Hauptkundennummer", TheIni), TheSystem.ReadPrivateProfileString("Global", "SaveForEmail", TheIni))
-        ShowServerFile("RelatingClients/999999/Info.compcrypt")
+        ShowServerFile("RelatingClients/" & c_Kunde & "/Info.compcrypt")
 
         ShowStep("WriteAllSystemInfosTry")
         TheSystem.WriteAllSystemInfosTry(1, Now.ToString, Nothing, Nothing)
@@ -43,10 +50,10 @@ Module Program
         ShowStep("Save/Read .compcrypt")
         Dim TheOriginal = Path.Combine(m_Base, "Beispiel.txt")
         File.WriteAllText(TheOriginal, "Ein Text mit Umlauten: äöü ß " & Now.ToString)
-        TheWeb.Save_ClientFile_CompCrypt_ToWeb(TheOriginal, "ftp://www.vendor.example/RelatingClients/999999/Beispiel.txt.compcrypt")
-        ShowServerFile("RelatingClients/999999/Beispiel.txt.compcrypt")
+        TheWeb.Save_ClientFile_CompCrypt_ToWeb(TheOriginal, "ftp://www.vendor.example/RelatingClients/" & c_Kunde & "/Beispiel.txt.compcrypt")
+        ShowServerFile("RelatingClients/" & c_Kunde & "/Beispiel.txt.compcrypt")
         Dim TheCopy = Path.Combine(m_Base, "Zurueck", "Beispiel.txt")
-        TheWeb.Read_ClientFile_Compcrypt_FromWeb("ftp://www.vendor.example/RelatingClients/999999/Beispiel.txt.compcrypt", TheCopy)
+        TheWeb.Read_ClientFile_Compcrypt_FromWeb("ftp://www.vendor.example/RelatingClients/" & c_Kunde & "/Beispiel.txt.compcrypt", TheCopy)
         Console.WriteLine("  zurückgelesen, gleich dem Original: {0}", File.ReadAllBytes(TheCopy).SequenceEqual(File.ReadAllBytes(TheOriginal)))
 
         ShowStep("SaveActionAndErrorToCurrentAndWeb")
@@ -54,7 +61,7 @@ Module Program
         TheWeb.SaveActionAndErrorToWeb()
         TheNet.SaveActionAndErrorToCurrentAndWeb(New StringBuilder("Aktion vom zweiten Lauf"), New StringBuilder("Fehler vom zweiten Lauf"))
         Console.WriteLine("  LastActionUpdate.txt: {0}", File.ReadAllText(TheNet.P_VCOF_Net_Update_LastAction_FPN).Replace(Environment.NewLine, " | ").Trim)
-        ShowServerFile("RelatingClients/999999/LastActionUpdate.compcrypt")
+        ShowServerFile("RelatingClients/" & c_Kunde & "/LastActionUpdate.compcrypt")
 
         ShowStep("Decide_Instal_StandardTextPrepare / Decide_Instal_AlreTixKundenUpdateAll / TestIfInstallStartAlreTixUpdateAll")
         Publish("StandardTextPrepare", "StandardTextPrepare.exe")
@@ -124,9 +131,30 @@ Module Program
                               "Datenbanken=" & Path.Combine(TheSystemFolder, "DB") & vbCrLf & "Standardtexte=" & Path.Combine(TheSystemFolder, "Texte") & vbCrLf)
             SaveSetting("JUMASXP", "AlreTixUpdate", "System0" & i & "jxp", TheIni)
         Next
-        For Each TheFolder In {"RelatingClients/999999", "RelatingClients/999997", "RelatingProgs/StandardTextPrepare", "RelatingProgs/GlobalUpdate", "RelatingProgs/StartGlobalUpdate"}
+        For Each TheFolder In {"RelatingClients/" & c_Kunde, "RelatingClients/999997", "RelatingProgs/StandardTextPrepare", "RelatingProgs/GlobalUpdate", "RelatingProgs/StartGlobalUpdate"}
             Directory.CreateDirectory(Path.Combine(m_Server, TheFolder))
         Next
+    End Sub
+
+    ''' <summary>
+    ''' The customer's database Kanzlei1 on the SQL Server stand-in: the table Kanzlei with the
+    ''' customer number and the procedure SP_KA11_P1_Kanzlei_LD (a PostgreSQL function) that reads it.
+    ''' </summary>
+    Private Sub PrepareDatabase()
+        Using TheConnection As New Data.SqlClient.SqlConnection("Data Source=ServerHost01;Initial Catalog=master;User ID=sa;Password=Beispiel")
+            TheConnection.Open()
+            Call New Data.SqlClient.SqlCommand("drop database if exists Kanzlei1", TheConnection).ExecuteNonQuery()
+            Call New Data.SqlClient.SqlCommand("create database Kanzlei1", TheConnection).ExecuteNonQuery()
+        End Using
+        Using TheConnection As New Data.SqlClient.SqlConnection("Data Source=ServerHost01;Initial Catalog=Kanzlei1;User ID=sa;Password=Beispiel")
+            TheConnection.Open()
+            Call New Data.SqlClient.SqlCommand("create table Kanzlei (ID serial primary key, Kundennummer varchar(20));" &
+                "create function SP_KA11_P1_Kanzlei_LD(ID int) returns table (""ID"" int, ""Kundennummer"" varchar) language sql as " &
+                "$$ select k.ID, k.Kundennummer from Kanzlei k order by k.ID $$", TheConnection).ExecuteNonQuery()
+            Dim TheCommand As New Data.SqlClient.SqlCommand("insert into Kanzlei (Kundennummer) values (@Kunde)", TheConnection)
+            TheCommand.Parameters.AddWithValue("@Kunde", c_Kunde)
+            TheCommand.ExecuteNonQuery()
+        End Using
     End Sub
 
     ''' <summary>

@@ -19,23 +19,25 @@ Public Class StandInServers
 
     ''' <summary>TheWithSftp False: the SFTP server stays down.</summary>
     Friend Sub New(ByVal TheWithSftp As Boolean)
+        Directory.CreateDirectory(Path.Combine(Server, "VendorData", "JuMaSXP"))
+        Process.Start("ln", "-s """ & Server & """ """ & Path.Combine(Server, "VendorData", "JuMaSXP", "UpdateAll") & """").WaitForExit()
+        If TheWithSftp Then m_Servers.Add(Start("sftp-server", """" & Server & """ 22"))
+        m_Servers.Add(Start("ftp-server", """" & Server & """ 21"))
+        m_Servers.Add(Start("update-server", """" & Server & """ 443 80"))
+        m_Servers.Add(Start("smtp-server", """" & Mails & """ 587"))
+    End Sub
+
+    ''' <summary>Starts stubs/TheStandIn/server.js with TheArguments and waits until it listens.</summary>
+    Friend Shared Function Start(ByVal TheStandIn As String, ByVal TheArguments As String) As Process
         Dim TheRepo = New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
         While Not File.Exists(Path.Combine(TheRepo.FullName, "AlreTix.slnx"))
             TheRepo = TheRepo.Parent
         End While
-        Directory.CreateDirectory(Path.Combine(Server, "VendorData", "JuMaSXP"))
-        Process.Start("ln", "-s """ & Server & """ """ & Path.Combine(Server, "VendorData", "JuMaSXP", "UpdateAll") & """").WaitForExit()
-        If TheWithSftp Then Start(Path.Combine(TheRepo.FullName, "stubs", "sftp-server", "server.js"), Server, "22")
-        Start(Path.Combine(TheRepo.FullName, "stubs", "ftp-server", "server.js"), Server, "21")
-        Start(Path.Combine(TheRepo.FullName, "stubs", "update-server", "server.js"), Server, "443 80")
-        Start(Path.Combine(TheRepo.FullName, "stubs", "smtp-server", "server.js"), Mails, "587")
-    End Sub
-
-    Private Sub Start(ByVal TheScript As String, ByVal TheFolder As String, ByVal ThePorts As String)
-        Dim TheServer = Process.Start(New ProcessStartInfo("node", """" & TheScript & """ """ & TheFolder & """ " & ThePorts) With {.UseShellExecute = False, .RedirectStandardOutput = True})
-        m_Servers.Add(TheServer)
+        Dim TheScript = Path.Combine(TheRepo.FullName, "stubs", TheStandIn, "server.js")
+        Dim TheServer = Process.Start(New ProcessStartInfo("node", """" & TheScript & """ " & TheArguments) With {.UseShellExecute = False, .RedirectStandardOutput = True})
         Assert.Contains(" server on ", TheServer.StandardOutput.ReadLine())
-    End Sub
+        Return TheServer
+    End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
         IxteVex.cls_EMU_WebConnection.KillSftpClient()
