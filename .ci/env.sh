@@ -25,3 +25,7 @@ if ! pg_lsclusters -h 2>/dev/null | grep -q online; then
 fi
 runuser -u postgres -- psql -tAc "select 1 from pg_roles where rolname = '$(id -un)'" | grep -q 1 || \
   runuser -u postgres -- createuser --superuser "$(id -un)"
+# No autovacuum: its worker processes come and go, and the program's process scan reads the
+# name of each process it lists.
+[ "$(psql -d postgres -tAc 'show autovacuum')" = off ] || \
+  { psql -d postgres -qc 'alter system set autovacuum = off' && psql -d postgres -qtAc 'select pg_reload_conf()' >/dev/null; }

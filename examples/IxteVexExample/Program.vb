@@ -38,6 +38,21 @@ Module Program
         TheDB.CreateConnectionClient(TheDB.ServerName(1), TheDB.CatalogName(1), 1)
         Console.WriteLine("  KundeNummer(1) = {0}", TheSystem.KundeNummer(1))
 
+        ShowStep("CreateClientDBValues, SaveDatabaseForUpdate, eine Änderung, RestoreDatabase")
+        Dim TheDBAction As New StringBuilder, TheDBError As New StringBuilder
+        TheDB.CreateClientDBValues(TheDBAction, TheDBError)
+        For i = 1 To 2
+            Console.WriteLine("  System{0}: Server-Version {1}", i, TheDB.Version(i))
+        Next
+        TheDB.SaveDatabaseForUpdate(TheDBAction, TheDBError, 1)
+        Dim TheBackup = Path.Combine(m_Base, "System1", "DB", "TempBackUpDB1.BAK")
+        Console.WriteLine("  Sicherung {0}: {1} Bytes", TheBackup, New FileInfo(TheBackup).Length)
+        Call New JalreLix.cls_DbGetByStoredProc().InsertUpdateText("update Kanzlei set Kundennummer = '4799'", 1)
+        Console.WriteLine("  nach der Änderung: KundeNummer(1) = {0}", TheSystem.KundeNummer(1))
+        TheDB.RestoreDatabase(TheDBAction, TheDBError, 1)
+        Console.WriteLine("  nach RestoreDatabase: KundeNummer(1) = {0}", TheSystem.KundeNummer(1))
+        Console.WriteLine("  Fehler: {0}", If(TheDBError.Length = 0, "keine", TheDBError.ToString))
+
         ShowStep("WriteAllGlobalSystemInfos (Kundennummer aus der Datenbank, sonst 999999)")
         TheSystem.WriteAllGlobalSystemInfos()
         Console.WriteLine("  Hauptkundennummer={0}, SaveForEmail={1}", TheSystem.ReadPrivateProfileString("Global", "Hauptkundennummer", TheIni), TheSystem.ReadPrivateProfileString("Global", "SaveForEmail", TheIni))

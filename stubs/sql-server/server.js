@@ -5,7 +5,8 @@
 // handed on to PostgreSQL through the served npm package pg: a procedure call runs the
 // PostgreSQL function of that name with its parameters by name, a statement runs as given with
 // [names], N'…' and @parameters made to run, in the database the login names, in lower case as
-// unquoted names are in PostgreSQL ("master" is PostgreSQL's "postgres").
+// unquoted names are in PostgreSQL ("master" is PostgreSQL's "postgres"). BACKUP and RESTORE
+// go to pg_dump and pg_restore.
 // node server.js [PORT]     PostgreSQL as PGHOST / PGPORT / PGUSER say (default: local socket)
 'use strict';
 const net = require('net');
@@ -13,6 +14,7 @@ const tls = require('tls');
 const fs = require('fs');
 const os = require('os');
 const { Duplex } = require('stream');
+const { execFile } = require('child_process');
 const pg = require('pg');
 
 const port = Number(process.argv[2] || 1433);
@@ -190,6 +192,13 @@ function translate(sql, names) {
   });
 }
 const ident = (name) => (/^[A-Za-z_][A-Za-z0-9_]*$/.test(name) ? name : '"' + name.replace(/"/g, '""') + '"');
+const unbracket = (name) => name.replace(/^\[(.*)\]$/, '$1').replace(/\]\]/g, ']');
+const databaseOf = (name) => (name.toLowerCase() === 'master' ? 'postgres' : name.toLowerCase());
+const postgres = { user: process.env.PGUSER || os.userInfo().username, host: process.env.PGHOST || '/var/run/postgresql' };
+// pg_dump / pg_restore of PostgreSQL with the stand-in's login.
+const run = (program, args) => new Promise((resolve, reject) => execFile(program, args,
+  { env: { ...process.env, PGUSER: postgres.user, PGHOST: postgres.host } },
+  (error, out, err) => (error ? reject(new Error(err || error.message)) : resolve())));
 const lastPart = (name) => name.split('.').pop().replace(/^\[|\]$/g, '');
 
 // ---- one client connection ----
@@ -298,14 +307,14 @@ class Session {
     ]);
   }
   async use(database) {
-    const name = database.toLowerCase() === 'master' ? 'postgres' : database.toLowerCase();
-    const db = new pg.Client({ user: process.env.PGUSER || os.userInfo().username, host: process.env.PGHOST || '/var/run/postgresql', database: name });
+    const db = new pg.Client({ ...postgres, database: databaseOf(database) });
     await db.connect();
     db.on('error', () => {});
     if (this.db) await this.db.end().catch(() => {});
     this.db = db;
   }
   async batch(text) {
+    if (/^\s*(use|backup|restore|alter\s+database)\b/im.test(text)) return this.statements(text);
     const sql = translate(text).trim();
     if (!sql.replace(/;/g, '').trim()) return this.reply([done(0xfd, 0, 0)]);
     try {
@@ -313,6 +322,32 @@ class Session {
       this.reply(results.map((res, i) => this.tokensOf(res, 0xfd, i < results.length - 1)));
     } catch (e) {
       this.reply([errorToken(e.message), done(0xfd, 2, 0)]);
+    }
+  }
+  // A batch with statements that the stand-in carries out itself, one statement after the other:
+  // USE, ALTER DATABASE … SET (accepted), BACKUP DATABASE / LOG … TO DISK (pg_dump of the
+  // database into that file), RESTORE DATABASE … FROM DISK (pg_restore of that file into the
+  // database, replacing its objects); the other statements go to PostgreSQL.
+  async statements(text) {
+    const tokens = [];
+    try {
+      for (const part of (text.match(/(?:'(?:[^']|'')*'|[^';])+/g) || []).map((p) => p.trim()).filter(Boolean)) {
+        let m;
+        if ((m = /^use\s+(\[(?:[^\]]|\]\])+\]|\S+)$/i.exec(part))) await this.use(unbracket(m[1]));
+        else if ((m = /^(backup|restore)\s+(?:database|log)\s+(\[(?:[^\]]|\]\])+\]|\S+)\s+(?:to|from)\s+disk\s*=\s*N?'((?:[^']|'')*)'/i.exec(part))) {
+          const database = databaseOf(unbracket(m[2])); const file = m[3].replace(/''/g, "'").replace(/\\/g, '/');
+          if (m[1].toLowerCase() === 'backup') await run('pg_dump', ['--format=custom', '--file=' + file, '--dbname=' + database]);
+          else await run('pg_restore', ['--clean', '--if-exists', '--dbname=' + database, file]);
+        } else if (!/^alter\s+database\b/i.test(part)) {
+          const results = [].concat(await this.db.query({ text: translate(part), rowMode: 'array' }));
+          tokens.push(...results.map((res) => this.tokensOf(res, 0xfd, true)));
+          continue;
+        }
+        tokens.push(done(0xfd, 1, 0));
+      }
+      this.reply([...tokens, done(0xfd, 0, 0)]);
+    } catch (e) {
+      this.reply([...tokens, errorToken(e.message), done(0xfd, 2, 0)]);
     }
   }
   tokensOf(res, token, more) {

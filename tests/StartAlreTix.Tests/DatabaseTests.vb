@@ -1,8 +1,9 @@
 Imports JalreLix
 
 ''' <summary>
-''' JalreLix's database classes and IxteVex's KundeNummer against the SQL Server stand-in, on
-''' connection reference 5 (KundeNummer: 1, emptied again afterwards).
+''' JalreLix's database classes, IxteVex's KundeNummer and its backup and restore against the SQL
+''' Server stand-in, on connection reference 5 (KundeNummer: 1, emptied again afterwards; the
+''' SMO connections: 3 and 4).
 ''' </summary>
 Public Class DatabaseTests
     Implements IClassFixture(Of SqlServerStandIn)
@@ -102,5 +103,43 @@ Public Class DatabaseTests
         TheRun.Run(Sub() TheTable = New cls_DbGetByStoredProc(New cls_DBDictionary("ID"), "SP_KA11_P1_Kanzlei_LD", 6).StoredProcRead(), 180)
         Assert.Null(TheTable)
         Assert.Equal({"Versuch 1", "Versuch 2", "Versuch 3", "Versuch 4", "Versuch 5", "Versuch 5"}, TheRun.Messages.ToArray)
+    End Sub
+    <Fact>
+    Public Sub TheBackupsLieWhereTheSettingsSayAndRestoreBringsBackTheRowsOfTheUpdateBackup()
+        Workstation.ClearSettings()
+        Dim TheDsn = Path.Combine(m_Folder, "Kanzlei.dsn"), TheIni = Path.Combine(m_Folder, "JuMaSXP.ini")
+        File.WriteAllText(TheDsn, "[ODBC]" & vbCrLf & "SERVER=ServerHost01" & vbCrLf & "Database=" & SqlServerStandIn.Database & vbCrLf)
+        File.WriteAllText(TheIni, "[Paths]" & vbCrLf & "FileDSN=" & TheDsn & vbCrLf & "Datenbanken=" & m_Folder & vbCrLf)
+        SaveSetting("JUMASXP", "AlreTixUpdate", "System03jxp", TheIni)
+        SaveSetting("JUMASXP", "AlreTixUpdate", "SicherungNacht03", m_Folder)
+        SaveSetting("JUMASXP", "AlreTixUpdate", "SicherungNachtDatei03", "Nacht")
+        Call New IxteVex.cls_EMU_NetConnection().KundenDaten()
+        Dim TheDB As New IxteVex.cls_EMU_SystemDB
+        Dim TheAction As New Text.StringBuilder, TheError As New Text.StringBuilder
+
+        TheDB.CreateClientDBValues(TheAction, TheError)
+        TheDB.SaveDatabaseNacht(TheAction, TheError, 3)
+        TheDB.SaveDatabase(TheAction, TheError, 3, m_Folder & "\Voll.BAK", m_Folder & "\Log.BAK")
+        TheDB.SaveDatabaseForUpdate(TheAction, TheError, 3)
+        Call New cls_DbGetByStoredProc().InsertUpdateText("update Kanzlei set Kundennummer = '9999' where ID = 1", c_Ref)
+        TheDB.RestoreDatabase(TheAction, TheError, 3)
+
+        Assert.Equal("", TheError.ToString)
+        Assert.Equal("13.0.4001", TheDB.Version(3))
+        Assert.All({"Nacht.BAK", "Voll.BAK", "Log.BAK", "TempBackUpDB3.BAK"}, Sub(f) Assert.True(New FileInfo(Path.Combine(m_Folder, f)).Length > 0, f))
+        Assert.Equal("4711", CStr(New cls_DbGetTextSelect("select Kundennummer from Kanzlei where ID = 1", c_Ref).TextSelectRead().Rows(0)(0)))
+    End Sub
+
+    <Fact>
+    Public Sub ABackupWithTheServerDownEndsInTheErrorText()
+        Dim TheDB As New IxteVex.cls_EMU_SystemDB
+        TheDB.CreateSMOConnectionClient("ServerHost01", "ServerHost01", SqlServerStandIn.Database, 4)
+        TheDB.Server(4).ConnectionContext.ServerInstance = "127.0.0.1,1"
+        Dim TheAction As New Text.StringBuilder, TheError As New Text.StringBuilder
+
+        TheDB.SaveDatabase(TheAction, TheError, 4, m_Folder & "\Weg.BAK", "")
+
+        Assert.Contains("Probleme  beim Sichern der Datenbank", TheError.ToString)
+        Assert.False(File.Exists(Path.Combine(m_Folder, "Weg.BAK")))
     End Sub
 End Class
