@@ -291,7 +291,6 @@ Public Class cls_FillDBFromControls
                             m_Control.Tag = "D;1;" + m_Control.Tag
 
                         End If
-                        ParameterDictionary.Add("Value", [ParamArray](WValue + 1))
                     Else
                         Return (0)
                     End If
