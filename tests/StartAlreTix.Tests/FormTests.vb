@@ -49,6 +49,7 @@ Public Class FormTests
         Dim chkBezahlt As New CheckBox With {.Tag = "R;Checked;Bezahlt"}
         Dim dtpDatum As New DateTimePicker With {.ShowCheckBox = True, .Checked = True, .Tag = "R;Value;Datum"}
         Dim btnBemerkung As New Button With {.Text = "alt", .Tag = "R;Text;Bemerkung;String;NULLV"}
+        Dim btnLeer As New Button With {.Text = "alt", .Tag = "R;Text;Leer;String;NULLN"}
         Dim pnlNotiz As New Panel With {.Tag = "R;NIX;Notiz;String;NULLV"}
         Dim grpLeer As New GroupBox With {.Tag = "R;NIX;Leer;String;NULLE"}
         Dim tsLeiste As New ToolStrip
@@ -58,14 +59,14 @@ Public Class FormTests
         pnlNotiz.Controls.Add(New Label With {.Tag = "R;Text;Name;String"})
         Dim TheSeen As New List(Of Object)
 
-        OnForm({lblName, txtName, lblBetrag, chkBezahlt, dtpDatum, btnBemerkung, pnlNotiz, grpLeer, tsLeiste},
+        OnForm({lblName, txtName, lblBetrag, chkBezahlt, dtpDatum, btnBemerkung, btnLeer, pnlNotiz, grpLeer, tsLeiste},
                Sub(f)
                    Call New cls_FillControlsFromDB().FillTheContainer(f, TheTable)
                    TheSeen.AddRange({txtName.Text, txtName.Enabled, lblName.ForeColor, lblBetrag.Text, chkBezahlt.Checked, dtpDatum.Checked,
-                                     btnBemerkung.Visible, pnlNotiz.Visible, pnlNotiz.Controls(0).Text, grpLeer.Enabled, tslName.Text, tsbBemerkung.Visible})
+                                     btnBemerkung.Visible, btnLeer.Text, pnlNotiz.Visible, pnlNotiz.Controls(0).Text, grpLeer.Enabled, tslName.Text, tsbBemerkung.Visible})
                End Sub)
 
-        Assert.Equal({"Kanzlei", False, Color.Red, "1.234,50", True, False, False, False, "Kanzlei", False, "Kanzlei", False}, TheSeen.ToArray)
+        Assert.Equal({"Kanzlei", False, Color.Red, "1.234,50", True, False, False, "", False, "Kanzlei", False, "Kanzlei", False}, TheSeen.ToArray)
         Assert.Empty(m_Run.Messages)
     End Sub
 
