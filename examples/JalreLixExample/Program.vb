@@ -8,8 +8,8 @@
 ''' </summary>
 Module Program
 
-    Private Const c_Db As String = "JalreLixBeispiel"
-    Private Const c_Server As String = "Data Source=ServerHost01;User ID=sa;Password=Beispiel;Initial Catalog="
+    Friend Const c_Db As String = "JalreLixBeispiel"
+    Friend Const c_Server As String = "Data Source=ServerHost01;User ID=sa;Password=Beispiel;Initial Catalog="
 
     <STAThread>
     Sub Main(ByVal TheArgs() As String)
@@ -25,7 +25,7 @@ Module Program
     ''' <summary>
     ''' The order table, its procedures (PostgreSQL functions): one order, the save of one field
     ''' (status 1 and red for an empty value; the value to show back, none for a choice), the save
-    ''' by table name, and the order list.
+    ''' by table name, and the order list; the files' table with its two procedures.
     ''' </summary>
     Private Sub PrepareDatabase()
         Using TheConnection As New SqlClient.SqlConnection(c_Server & "master")
@@ -57,7 +57,15 @@ create function SP_Auftrag_SAVE14(ID int, ColName varchar, TypeName varchar, Val
   execute format('update Auftrag set %I = %L where ID = %s', lower(ColName), Value, SP_Auftrag_SAVE14.ID); return query select 0; end $$;
 create function SP_Auftraege_Liste(Bis timestamp) returns table (""STR_Kunde"" varchar, ""CUR_Betrag"" numeric, ""INT_Anzahl"" int,
   ""PRZ_Anteil"" numeric, ""DAT_Datum"" timestamp) language sql as $$
-  select Kunde, Betrag, 0, Betrag * 100 / sum(Betrag) over (), Datum from Auftrag where Datum <= Bis order by ID $$", TheConnection).ExecuteNonQuery()
+  select Kunde, Betrag, 0, Betrag * 100 / sum(Betrag) over (), Datum from Auftrag where Datum <= Bis order by ID $$;
+create table Dateien (ID serial primary key, KA50_P1_Kunden_FID int, KA50_P1_Auftraege_FID int, TypDerDatei int, NameDerDatei varchar(260),
+  TextDerDatei bytea);
+create function SP_KA50_P1_Dateien_GET_IDByName14(IDKunde int, DateiName varchar) returns table (""ID"" int) language sql as $$
+  select ID from Dateien where KA50_P1_Kunden_FID = IDKunde and NameDerDatei = DateiName $$;
+create function SP_KA50_P1_Dateien_LD_Down_1Datei14(ID int) returns table (""KA50_P1_Kunden_FID"" int, ""KA50_P1_Auftraege_FID"" int,
+  ""TypDerDatei"" int, ""NameDerDatei"" varchar, ""TextDerDatei"" bytea) language sql as $$
+  select KA50_P1_Kunden_FID, KA50_P1_Auftraege_FID, TypDerDatei, NameDerDatei, TextDerDatei from Dateien d
+  where d.ID = SP_KA50_P1_Dateien_LD_Down_1Datei14.ID $$", TheConnection).ExecuteNonQuery()
         End Using
     End Sub
 End Module
@@ -151,6 +159,18 @@ Public Class frm_Beispiel
         rbEilig.Checked = True
         Console.WriteLine("  DB_Fill (RadioButton eilig) = {0}: Status = {1}", New cls_FillDBFromControls(rbEilig, 1, 1, Name, "Beispiel", 0).DB_Fill(), ReadBack("Status"))
         Console.WriteLine("  aus der Datenbank: Kunde = {0}", ReadBack("Kunde"))
+
+        ShowStep("Dateien: FileToDataBase, InsertUpdateText, StoredProcRead1, FileFromDBDateienByName")
+        Dim TheFolder = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "JalreLixBeispiel")).FullName
+        File.WriteAllText(Path.Combine(TheFolder, "Info.txt"), "Information zu Auftrag 1")
+        Call New cls_FileFromToDataBase(Path.Combine(TheFolder, "Info.txt"), "dbo.Dateien", "TextDerDatei", c_Server & c_Db).FileToDataBase()
+        Call New cls_DbGetByStoredProc().InsertUpdateText("update Dateien set KA50_P1_Kunden_FID = 1, NameDerDatei = 'Info.txt' where NameDerDatei is null", 1)
+        Dim TheSuche As New cls_DBDictionary(2)
+        TheSuche.Add("IDKunde", 1)
+        TheSuche.Add("DateiName", "Info.txt")
+        Console.WriteLine("  StoredProcRead1 (SP_KA50_P1_Dateien_GET_IDByName14): ID {0}", New cls_DbGetByStoredProc().StoredProcRead1(TheSuche, "SP_KA50_P1_Dateien_GET_IDByName14", {1}).Rows(0)("ID"))
+        Dim TheDatei = New cls_FilesFromDB(1, 1, Directory.CreateDirectory(Path.Combine(TheFolder, "aus der Datenbank")).FullName).FileFromDBDateienByName("Info.txt", True)
+        Console.WriteLine("  {0}: {1}", TheDatei, File.ReadAllText(TheDatei))
 
         ShowStep("cls_FillDataGridView (SP_Auftraege_Liste)")
         Call New cls_FillDataGridView(New cls_DBDictionary("Bis", New Date(2026, 12, 31)), "SP_Auftraege_Liste", 1, grdAuftraege).FillGridView(m_Grid, False)
