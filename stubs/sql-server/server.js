@@ -254,7 +254,7 @@ class Session {
     this.encrypt = encryption === 1 || encryption === 3;
     const data = Buffer.from([13, 0, 0x0f, 0xa1, 0, 0, this.encrypt ? 1 : 2, 0, 0]);
     const head = Buffer.from([0, 0, 21, 0, 6, 1, 0, 27, 0, 1, 2, 0, 28, 0, 1, 4, 0, 29, 0, 1, 0xff]);
-    this.reply([head, data.subarray(0, 6), data.subarray(6, 7), data.subarray(7, 8), data.subarray(8, 9)]);
+    this.reply([head, data]);
     if (this.encrypt) this.startTls();
   }
   // During the handshake TLS records travel inside TDS pre-login packets; afterwards the TLS
