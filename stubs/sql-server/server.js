@@ -19,6 +19,7 @@ const pg = require('pg');
 
 const port = Number(process.argv[2] || 1433);
 const certDir = process.env.SQL_CERT_DIR || '/var/lib/alretix-test-certs';
+let secureContext; // made at the first encrypted connection
 for (const oid of [1082, 1114, 1184]) pg.types.setTypeParser(oid, (v) => v);
 
 // ---- writing tokens ----
@@ -199,7 +200,7 @@ const postgres = { user: process.env.PGUSER || os.userInfo().username, host: pro
 const run = (program, args) => new Promise((resolve, reject) => execFile(program, args,
   { env: { ...process.env, PGUSER: postgres.user, PGHOST: postgres.host } },
   (error, out, err) => (error ? reject(new Error(err || error.message)) : resolve())));
-const lastPart = (name) => name.split('.').pop().replace(/^\[|\]$/g, '');
+const lastPart = (name) => unbracket(name.split('.').pop());
 
 // ---- one client connection ----
 class Session {
@@ -251,11 +252,11 @@ class Session {
     for (let i = 0; payload[i] !== 0xff; i += 5) {
       if (payload[i] === 1) encryption = payload[payload.readUInt16BE(i + 1)];
     }
-    this.encrypt = encryption === 1 || encryption === 3;
-    const data = Buffer.from([13, 0, 0x0f, 0xa1, 0, 0, this.encrypt ? 1 : 2, 0, 0]);
+    const encrypt = encryption === 1 || encryption === 3;
+    const data = Buffer.from([13, 0, 0x0f, 0xa1, 0, 0, encrypt ? 1 : 2, 0, 0]);
     const head = Buffer.from([0, 0, 21, 0, 6, 1, 0, 27, 0, 1, 2, 0, 28, 0, 1, 4, 0, 29, 0, 1, 0xff]);
     this.reply([head, data]);
-    if (this.encrypt) this.startTls();
+    if (encrypt) this.startTls();
   }
   // During the handshake TLS records travel inside TDS pre-login packets; afterwards the TLS
   // stream runs on the socket itself and carries the TDS packets.
@@ -281,20 +282,17 @@ class Session {
       }
       if (!inHandshake && buf.length) { carrier.push(buf); buf = Buffer.alloc(0); }
     });
-    const secure = new tls.TLSSocket(carrier, {
-      isServer: true,
-      secureContext: tls.createSecureContext({
-        key: fs.readFileSync(certDir + '/update.example.key'), cert: fs.readFileSync(certDir + '/update.example.crt'),
-        minVersion: 'TLSv1.2', maxVersion: 'TLSv1.2' }),
-    });
+    secureContext = secureContext || tls.createSecureContext({
+      key: fs.readFileSync(certDir + '/update.example.key'), cert: fs.readFileSync(certDir + '/update.example.crt'),
+      minVersion: 'TLSv1.2', maxVersion: 'TLSv1.2' });
+    const secure = new tls.TLSSocket(carrier, { isServer: true, secureContext });
     secure.on('data', (d) => this.received(d));
     secure.on('error', () => socket.destroy());
     this.send = (b) => secure.write(b);
   }
   async login(payload) {
-    const r = new Reader(payload);
     this.packetSize = Math.max(512, Math.min(32767, payload.readUInt32LE(8)));
-    const at = (offset) => r.buf.subarray(payload.readUInt16LE(offset), payload.readUInt16LE(offset) + payload.readUInt16LE(offset + 2) * 2).toString('utf16le');
+    const at = (offset) => payload.subarray(payload.readUInt16LE(offset), payload.readUInt16LE(offset) + payload.readUInt16LE(offset + 2) * 2).toString('utf16le');
     const database = at(68) || 'master';
     await this.use(database);
     const version = Buffer.from([0x74, 0, 0, 4]);
@@ -355,8 +353,7 @@ class Session {
     if (!res.fields || !res.fields.length || (res.fields.length === 1 && res.fields[0].dataTypeID === 2278)) {
       return done(token, status, res.command === 'SELECT' ? 0 : res.rowCount);
     }
-    const rows = res.rows.map((row) => res.fields.map((f, i) => (Array.isArray(row) ? row[i] : row[f.name])));
-    return Buffer.concat([resultSet(columnsOf(res.fields, rows), rows), done(token, status, rows.length)]);
+    return Buffer.concat([resultSet(columnsOf(res.fields, res.rows), res.rows), done(token, status, res.rows.length)]);
   }
   async rpc(r) {
     const nameLength = r.u16();
