@@ -7,5 +7,8 @@ bash .ci/install.sh || exit 1
 source .ci/env.sh
 dotnet build 003_StartAlreTix/src/StartAlreTix.vbproj -nologo -v q || exit 1
 bin=003_StartAlreTix/src/bin/Debug/net48
+# The trace (setting ShowTraceP) writes to C:\tmp, which under Mono is the folder C:/tmp below the
+# working folder; Mono would make its own folder literally named "C:\tmp" and write beside it.
+mkdir -p "C:/tmp"
 [ -x "$bin/Start AlreTix" ] || cp "$(readlink -f "$(command -v mono)")" "$bin/Start AlreTix"
 exec "$bin/Start AlreTix" "$bin/Start AlreTix.exe" "$@"

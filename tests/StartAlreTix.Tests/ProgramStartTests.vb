@@ -56,4 +56,25 @@ Public Class ProgramStartTests
             End Using
         End Using
     End Sub
+
+    <Fact>
+    Public Sub ShowTracePWritesAFilePerPosition()
+        Dim TheStation As New Workstation()
+        TheStation.WriteServer()
+        SaveSetting("JUMASXP", "PfadDefinition", "ShowTraceP", "J")
+        Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree("SOFTWARE\Microsoft\Windows\CurrentVersion\Uninstall", False)
+        ' The start command, from a checkout without the folder that stands in for C:\tmp.
+        Dim TheTrace = Path.Combine(StandInServers.Checkout(), "C:", "tmp")
+        If Directory.Exists(TheTrace) Then Directory.Delete(TheTrace, True)
+        Using TheProgram = Process.Start(New ProcessStartInfo("bash", """" & Path.Combine(StandInServers.Checkout(), ".ci", "start.sh") & """") With {.UseShellExecute = False})
+            Try
+                Assert.True(TheProgram.WaitForExit(180000), "the program still runs")
+            Finally
+                If Not TheProgram.HasExited Then TheProgram.Kill()
+            End Try
+        End Using
+        Dim ThePositions = If(Directory.Exists(TheTrace), Directory.GetFiles(TheTrace), {}).Select(Function(f) Path.GetFileName(f).Substring(0, 12)).OrderBy(Function(n) n).ToArray
+        Assert.Equal({"Position 001", "Position 002", "Position 003", "Position 004", "Position 005", "Position 006", "Position 007", "Position 017", "Position 018", "Position 021", "Position 022", "Position 023", "Position 026"}, ThePositions)
+        Assert.Contains("started", TheStation.Log("AlreTixXp.log"))
+    End Sub
 End Class

@@ -29,14 +29,19 @@ Public Class StandInServers
 
     ''' <summary>Starts stubs/TheStandIn/server.js with TheArguments and waits until it listens.</summary>
     Friend Shared Function Start(ByVal TheStandIn As String, ByVal TheArguments As String) As Process
+        Dim TheScript = Path.Combine(Checkout(), "stubs", TheStandIn, "server.js")
+        Dim TheServer = Process.Start(New ProcessStartInfo("node", """" & TheScript & """ " & TheArguments) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        Assert.Contains(" server on ", TheServer.StandardOutput.ReadLine())
+        Return TheServer
+    End Function
+
+    ''' <summary>The checkout's folder (the one with AlreTix.slnx) above the tests' build folder.</summary>
+    Friend Shared Function Checkout() As String
         Dim TheRepo = New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
         While Not File.Exists(Path.Combine(TheRepo.FullName, "AlreTix.slnx"))
             TheRepo = TheRepo.Parent
         End While
-        Dim TheScript = Path.Combine(TheRepo.FullName, "stubs", TheStandIn, "server.js")
-        Dim TheServer = Process.Start(New ProcessStartInfo("node", """" & TheScript & """ " & TheArguments) With {.UseShellExecute = False, .RedirectStandardOutput = True})
-        Assert.Contains(" server on ", TheServer.StandardOutput.ReadLine())
-        Return TheServer
+        Return TheRepo.FullName
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose

@@ -108,21 +108,6 @@ Public Class StartFlowTests
     End Sub
 
     <Fact>
-    Public Sub ShowTracePWritesAFilePerPosition()
-        Dim TheStation As New Workstation()
-        TheStation.WriteServer()
-        SaveSetting("JUMASXP", "PfadDefinition", "ShowTraceP", "J")
-        Dim TheTrace = Path.Combine(Environment.CurrentDirectory, "C:", "tmp")
-        For Each TheOld In Directory.GetFiles(TheTrace)
-            File.Delete(TheOld)
-        Next
-        Dim TheRun As New MainFormRun
-        TheRun.Run()
-        Dim ThePositions = Directory.GetFiles(TheTrace).Select(Function(f) Path.GetFileName(f).Substring(0, 12)).OrderBy(Function(n) n).ToArray
-        Assert.Equal({"Position 001", "Position 002", "Position 003", "Position 004", "Position 005", "Position 006", "Position 007", "Position 017", "Position 018", "Position 021", "Position 022", "Position 023", "Position 026"}, ThePositions)
-    End Sub
-
-    <Fact>
     Public Sub KeyOneShowsTheSetupButtonsAndKeyThreeTheTestMessages()
         Dim TheStation As New Workstation()
         TheStation.WriteServer()

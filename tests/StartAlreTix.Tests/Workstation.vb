@@ -13,8 +13,6 @@ Friend Class Workstation
     Public Sub New(Optional ByVal TheWithSettings As Boolean = True)
         ClearSettings()
         Environment.SetEnvironmentVariable("STUB_LOG_DIR", Root)
-        ' The program traces to C:\tmp: a folder C:/tmp in the working folder stands in for it.
-        Directory.CreateDirectory(Path.Combine(Environment.CurrentDirectory, "C:", "tmp"))
         If TheWithSettings Then
             SaveSetting("JUMASXP", "PfadDefinition", "SoftwareApp", SoftwareApp)
             SaveSetting("JUMASXP", "PfadDefinition", "IsTerminalServerConnected", "N")
