@@ -62,11 +62,13 @@ Public Class ProgramStartTests
         Dim TheStation As New Workstation()
         TheStation.WriteServer()
         SaveSetting("JUMASXP", "PfadDefinition", "ShowTraceP", "J")
+        ' No previous version to uninstall (FormDeinstall would wait for its user).
         Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree("SOFTWARE\Microsoft\Windows\CurrentVersion\Uninstall", False)
         ' The start command, from a checkout without the folder that stands in for C:\tmp.
-        Dim TheTrace = Path.Combine(StandInServers.Checkout(), "C:", "tmp")
+        Dim TheCheckout = StandInServers.Checkout()
+        Dim TheTrace = Path.Combine(TheCheckout, "C:", "tmp")
         If Directory.Exists(TheTrace) Then Directory.Delete(TheTrace, True)
-        Using TheProgram = Process.Start(New ProcessStartInfo("bash", """" & Path.Combine(StandInServers.Checkout(), ".ci", "start.sh") & """") With {.UseShellExecute = False})
+        Using TheProgram = Process.Start(New ProcessStartInfo("bash", """" & Path.Combine(TheCheckout, ".ci", "start.sh") & """") With {.UseShellExecute = False})
             Try
                 Assert.True(TheProgram.WaitForExit(180000), "the program still runs")
             Finally
