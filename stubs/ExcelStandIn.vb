@@ -15,7 +15,7 @@ Namespace Microsoft.Office.Interop.Excel
     End Enum
 
     Public Enum XlReadingOrder
-        xlRTL = -5004
+        xlContext = -5002
     End Enum
 
     Public Enum XlUnderlineStyle

@@ -1,9 +1,9 @@
 Public Class cls_Datum
     Public Function TrySetDatum(TheInitialDate As Date, TheInitialDay As String, TheInitialMonth As String, TheInitialYear As String) As Date
         Dim lastDay As Integer
-        ' Years outside 2011 to 2020 or months outside 1 to 12 return the initial date unchanged.
-        ' Val yields 0 for text that is not a number, so such input is rejected.
-        If Val(TheInitialYear) < 2011 Or Val(TheInitialYear) > 2020 Then Return TheInitialDate
+        ' Years outside 2011 to the current year or months outside 1 to 12 return the initial date
+        ' unchanged. Val yields 0 for text that is not a number, so such input is rejected.
+        If Val(TheInitialYear) < 2011 Or Val(TheInitialYear) > Now.Year Then Return TheInitialDate
         If Val(TheInitialMonth) < 1 Or Val(TheInitialMonth) > 12 Then Return TheInitialDate
         lastDay = Date.DaysInMonth(Val(TheInitialYear), Val(TheInitialMonth))
         ' Here a day past the month end is rejected, while the Integer overload clamps it.

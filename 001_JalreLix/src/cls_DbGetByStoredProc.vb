@@ -100,6 +100,7 @@ Public Class cls_DbGetByStoredProc
                 ' A Nothing adapter counts as a failed attempt and leads to the waiting notice
                 ' below.
                 If xSqlDataAdapter Is Nothing Then
+                    If Not (xSQLConnection Is Nothing) Then xSQLConnection.Close()
                 Else
                     ' StoredProcRead_Read returns 0 on success and -1 on failure, so ">= 0" means
                     ' the fill worked.
@@ -231,6 +232,7 @@ Public Class cls_DbGetByStoredProc
                     xSQLConnection.Close()
                     Return xNewTable
                 Catch ex As Exception
+                    If xSQLConnection IsNot Nothing Then xSQLConnection.Close()
                     Dim MyfrmTemp As New frm_TextMitWait(5000, xCountAttempts, "Die Verbindung1 zum Server wurde unterbrochen. Es wird versucht, sie wieder herzustellen.")
                     MyfrmTemp.ShowDialog()
                 End Try
@@ -374,6 +376,8 @@ Public Class cls_DbGetByStoredProc
             Return xNewTable
         Catch DbException As DBConcurrencyException
             Throw
+        Finally
+            If xSQLConnection IsNot Nothing Then xSQLConnection.Close()
         End Try
     End Function
 End Class

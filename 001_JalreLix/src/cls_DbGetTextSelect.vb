@@ -54,8 +54,7 @@ Public Class cls_DbGetTextSelect
         Dim MyFrmTextMitWait As frm_TextMitWait
         Dim Versuch As Integer = 0
 
-        ' Only DBConcurrencyException leads to another attempt. Any other exception leaves the
-        ' method at once.
+        ' Any exception, such as a lost connection, leads to another attempt.
         While Versuch < 5
             Try
                 Versuch += 1
@@ -77,7 +76,8 @@ Public Class cls_DbGetTextSelect
                 MyDataAdapter.Fill(MyDataTable)
                 MyConnection.Close()
                 Return MyDataTable
-            Catch DbExp As DBConcurrencyException
+            Catch DbExp As Exception
+                If MyConnection IsNot Nothing Then MyConnection.Close()
                 ' The modal dialog holds each retry until it closes, and it receives the
                 ' attempt number.
                 MyFrmTextMitWait = New frm_TextMitWait(5000, Versuch, "Die Verbindung1 zum Server wurde unterbrochen. Es wird versucht, sie wieder herzustellen.")

@@ -30,7 +30,7 @@ Public Class cls_DrawListbox
         Try
 
             If Not m_DataTable Is Nothing Then
-                If Not m_DataTable.Rows(0) Is Nothing Then
+                If m_DataTable.Rows.Count > 0 Then
 
                     ' DrawItem can arrive with Index -1. That read then throws, and the error is
                     ' reported below.
@@ -46,7 +46,9 @@ Public Class cls_DrawListbox
                         End If
                     End If
 
-                    m_DrawItemEventArgs.Graphics.DrawString(TheText, TheFont, New System.Drawing.SolidBrush(m_DrawItemEventArgs.ForeColor), m_DrawItemEventArgs.Bounds.X, m_DrawItemEventArgs.Bounds.Y)
+                    Using TheBrush As New System.Drawing.SolidBrush(m_DrawItemEventArgs.ForeColor)
+                        m_DrawItemEventArgs.Graphics.DrawString(TheText, TheFont, TheBrush, m_DrawItemEventArgs.Bounds.X, m_DrawItemEventArgs.Bounds.Y)
+                    End Using
 
                 End If
             End If

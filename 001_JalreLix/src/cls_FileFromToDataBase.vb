@@ -25,8 +25,11 @@ Public Class cls_FileFromToDataBase
         Command.Parameters.Add("@pdf", SqlDbType.Binary).Value = pdf
 
         MySqlConnection.Open()
-        Command.ExecuteNonQuery()
-        MySqlConnection.Close()
+        Try
+            Command.ExecuteNonQuery()
+        Finally
+            MySqlConnection.Close()
+        End Try
     End Sub
 
     ''' <summary>

@@ -138,7 +138,7 @@ Public Class cls_FillControlsFromDB
 
                 If TypeOf TheControl Is TextBox Or TypeOf TheControl Is Label Or TypeOf TheControl Is CheckBox Then
                     If INDEXR > -1 Then
-                        If Not ArrayTag.GetUpperBound(0) < 4 Then
+                        If Not ArrayTag.GetUpperBound(0) < INDEXR + 4 Then
                             If ArrayTag(INDEXR + 4) = "FEV" Then
                                 If TheDataTable.Columns.IndexOf(ArrayTag(INDEXR + 2) & "_F") > -1 Then
                                     ' Reads the companion column "<field>_F". FD disables, FE
@@ -161,12 +161,12 @@ Public Class cls_FillControlsFromDB
 
                 If TypeOf TheControl Is TextBox Or TypeOf TheControl Is Label Then
                     If INDEXR > -1 Then
-                        If Not ArrayTag.GetUpperBound(0) < 5 Then
+                        If Not ArrayTag.GetUpperBound(0) < INDEXR + 5 Then
                             If ArrayTag(INDEXR + 5) = "COLOR" Then
                                 If TheDataTable.Columns.IndexOf(ArrayTag(INDEXR + 2) & "_L") > -1 Then
                                     ' Reads the companion column "<field>_L". The label it colours
                                     ' is the one named after the "L" marker in the same tag.
-                                    SetLabelColor(TheControl, ArrayTag, TheDataTable.Rows(0)(ArrayTag(INDEXR + 2) & "_L"))
+                                    SetLabelColor(TheControl, ArrayTag, TheDataTable.Rows(0)(ArrayTag(INDEXR + 2) & "_L").ToString)
                                 End If
                             End If
                         End If
@@ -233,17 +233,17 @@ Public Class cls_FillControlsFromDB
                             End If
                         End If
 
-                        If Not ArrayTag.GetUpperBound(0) < 5 Then
+                        If Not ArrayTag.GetUpperBound(0) < INDEXR + 5 Then
                             If ArrayTag(INDEXR + 5) = "COLOR" Then
                                 If TheDataTable.Columns.IndexOf(ArrayTag(INDEXR + 2) & "_L") > -1 Then
-                                    SetLabelColor(TheControl, ArrayTag, TheDataTable.Rows(0)(ArrayTag(INDEXR + 2) & "_L"))
+                                    SetLabelColor(TheControl, ArrayTag, TheDataTable.Rows(0)(ArrayTag(INDEXR + 2) & "_L").ToString)
                                 End If
                             End If
                         End If
                     End If
                 ElseIf TypeOf TheControl Is ListBox Then
                 ElseIf TypeOf TheControl Is Button Then
-                    If TheDataTable.Columns.IndexOf(ArrayTag(INDEXR + 2)) > -1 Then
+                    If INDEXR > -1 AndAlso TheDataTable.Columns.IndexOf(ArrayTag(INDEXR + 2)) > -1 Then
                         CType(TheControl, Button).Visible = True
                         ' Visible is set to True before the null rule, so a button hidden for an
                         ' earlier null comes back when a value is present.
@@ -294,9 +294,10 @@ Public Class cls_FillControlsFromDB
         Dim INDEXL As Integer = 0
         Dim INDEXW As Integer = 0
 
-        Try
-            ' Only top-level items are visited; items inside drop-downs are not filled.
-            For Each FR In TheContainer.Items
+        ' Only top-level items are visited; items inside drop-downs are not filled. An error is
+        ' reported per item, and the items after it are still filled.
+        For Each FR In TheContainer.Items
+            Try
                 If Not FR.Tag Is Nothing Then
                     ArrayTag = FR.Tag.Split(";")
                     INDEXR = GetIndexOf("R", ArrayTag)
@@ -368,11 +369,11 @@ Public Class cls_FillControlsFromDB
                     ElseIf TypeOf FR Is ToolStripProgressBar Then
                     End If
                 End If
-            Next
-        Catch ex As Exception
-            Dim Fehler As New cls_Error(m_ClassName, "FillAllToolstripItems", ex)
-            Dim X As Integer = Fehler.PresentFrameErrors()
-        End Try
+            Catch ex As Exception
+                Dim Fehler As New cls_Error(m_ClassName, "FillAllToolstripItems", ex)
+                Dim X As Integer = Fehler.PresentFrameErrors()
+            End Try
+        Next
     End Sub
     '16_3 START
     Private Function GetIndexOf(ByVal TheChar As String, ByVal TheString() As String) As Integer
@@ -498,9 +499,7 @@ Public Class cls_FillControlsFromDB
                                             Select Case ArrayTag(INDEXR + 4)
                                                 Case "NULLV" : TTS.Visible = False
                                                 Case "NULLN" : TTS.Text = ""
-                                                ' CStr on DBNull throws. The empty handler swallows
-                                                ' it, so the item keeps its previous text.
-                                                Case Else : TTS.Text = CStr(TheDataTable.Rows(0)(ArrayTag(INDEXR + 2)))
+                                                Case Else : TTS.Text = ""
                                             End Select
                                         Catch ex As Exception
                                         End Try
@@ -529,12 +528,12 @@ Public Class cls_FillControlsFromDB
                                 ' and NullValue need. The tag gives the bound property (R+1), the
                                 ' column (R+2) and the format (R+3).
                                 Dim TheBinding As New Binding(ArrayTag(INDEXR + 1), TheBindingSource, ArrayTag(INDEXR + 2), True)
-                                TheBinding.FormatString = ArrayTag(INDEXR + 3)
+                                If ArrayTag(INDEXR + 3) <> "String" Then TheBinding.FormatString = ArrayTag(INDEXR + 3)
                                 Control.DataBindings.Add(TheBinding)
                                 ' Prepends "D;<loaded value>;" to the tag. GetIndexOf returns the
                                 ' first exact match, so the R and W markers are still found in
                                 ' later splits, now two positions further on.
-                                If INDEXW > -1 Then Control.Tag = ("D;" & CStr(TheDataTable.Rows(0)(ArrayTag(INDEXR + 2))) & ";") + Control.Tag
+                                If INDEXW > -1 Then Control.Tag = ("D;" & CStr(If(TheDataTable.Rows(0)(ArrayTag(INDEXR + 2)) Is DBNull.Value, "", TheDataTable.Rows(0)(ArrayTag(INDEXR + 2)))) & ";") + Control.Tag
                                 Select Case ArrayTag(INDEXR + 4)
                                     Case "NULLV" : TheBinding.NullValue = "Invisible"
                                     ' NULL0 shows 0 for a null field, and NULLN shows an empty

@@ -110,7 +110,7 @@ Public Class cls_FillDBFromControls
 
                         Case "CB"
                             TestDict.Add("Value", CType(m_Control, ComboBox).SelectedValue)
-                            If CType(m_Control, ComboBox).SelectedValue = Nothing Then
+                            If CType(m_Control, ComboBox).SelectedValue Is Nothing Then
                                 Return (0)
                             End If
 
@@ -154,7 +154,7 @@ Public Class cls_FillDBFromControls
                                         End If
 
                                     Case "CB"
-                                        CType(m_Control, ComboBox).ValueMember = RetDataTable.Rows(0).Item(2)
+                                        CType(m_Control, ComboBox).SelectedValue = RetDataTable.Rows(0).Item(2)
 
                                     Case Else
                                 End Select
@@ -257,17 +257,17 @@ Public Class cls_FillDBFromControls
         WDscr = GetIndexOf("W", [ParamArray])
         WValue = GetIndexOf("V", [ParamArray])
 
-        ' The procedure name is built from the table token, e.g. "W;RB;KA50;…" gives
-        ' "SP_KA50_SAVE14".
-        m_StoredProc = "SP_" & [ParamArray](WDscr + 2) & "_SAVE14"
-
-        ParameterDictionary = New cls_DBDictionary(10)
-        ParameterDictionary.Add("ID", m_RowID)
-        ParameterDictionary.Add("ColName", [ParamArray](WDscr + 3))
-        ParameterDictionary.Add("TypeName", [ParamArray](WDscr + 4))
-
         ' Wert aus feld lesen und in geeignetes Transferfeld schreiben
         If WDscr > -1 And WValue > -1 Then
+
+            ' The procedure name is built from the table token, e.g. "W;RB;KA50;…" gives
+            ' "SP_KA50_SAVE14".
+            m_StoredProc = "SP_" & [ParamArray](WDscr + 2) & "_SAVE14"
+
+            ParameterDictionary = New cls_DBDictionary(10)
+            ParameterDictionary.Add("ID", m_RowID)
+            ParameterDictionary.Add("ColName", [ParamArray](WDscr + 3))
+            ParameterDictionary.Add("TypeName", [ParamArray](WDscr + 4))
 
             Select Case [ParamArray](WDscr + 1)
 

@@ -65,9 +65,8 @@ Public Class cls_FillDataGridView
             Index = 0
 
             Do While Index <= [Until]
-                ' Substring(0, 4) throws for a column name shorter than four characters. Columns
-                ' after it are then left unformatted.
-                TestString = TheDataGridview.Columns(Index).Name.Substring(0, 4)
+                ' A column name shorter than four characters is taken whole and has no prefix.
+                TestString = Left(TheDataGridview.Columns(Index).Name, 4)
                 ' The prefix is stripped for the header, so "CUR_Amount" shows as "Amount". Names
                 ' without a known prefix keep their full name as the header.
                 Select Case TestString

@@ -27,6 +27,7 @@ Public Class cls_PaintGroupBox
         ' group box makes the brush constructor throw.
         Dim brush As Brush = New System.Drawing.Drawing2D.LinearGradientBrush(rec, TheColor1, TheColor2, System.Drawing.Drawing2D.LinearGradientMode.Vertical)
         m_PaintEventArgs.Graphics.FillRectangle(brush, rec)
+        brush.Dispose()
         If TheWithShadow Then
             ShadowToGroupBox()
         End If

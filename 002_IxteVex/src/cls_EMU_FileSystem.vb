@@ -175,10 +175,13 @@ Public Class cls_EMU_FileSystem
             myKey_drive = myKey.OpenSubKey(myDriveLetter)
             ' Case is ignored. A subkey without RemotePath throws, and this method has no catch.
             If myKey_drive.GetValue("RemotePath").ToString.ToUpper = myUNC_Base.ToUpper Then
-                myAct_Local = myDriveLetter & ":"
+                myAct_Local = myDriveLetter & ":" & Path.DirectorySeparatorChar
+                myKey_drive.Close()
                 Exit For
             End If
+            myKey_drive.Close()
         Next
+        myKey.Close()
 
         If myAct_Local = "" Then
             Return TheUNC_FPN

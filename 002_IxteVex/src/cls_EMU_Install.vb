@@ -106,7 +106,7 @@ Public Class cls_EMU_Install
             SaveSetting(m_EMU_System.P_CCOF_JUMASXP, m_EMU_System.P_CCOF_AlreTixUpdate, "C2021b_Start_Decide_Instal_StandardTextPrepare", sOldVersion)
 
 
-            If sOldVersion > sNewVersion Then
+            If sOldVersion <> String.Empty AndAlso New Version(sOldVersion) > New Version(sNewVersion) Then
                 flagcurrent = False
             Else
                 flagcurrent = True
@@ -447,7 +447,7 @@ Public Class cls_EMU_Install
             SaveSetting(m_EMU_System.P_CCOF_JUMASXP, m_EMU_System.P_CCOF_AlreTixUpdate, "C21b_Start_Decide_Instal_AlreTixKundenUpdateAll", sOldVersion)
 
 
-            If sOldVersion > sNewVersion Then
+            If sOldVersion <> String.Empty AndAlso New Version(sOldVersion) > New Version(sNewVersion) Then
                 flagcurrent = False
             Else
                 flagcurrent = True
@@ -534,10 +534,10 @@ Public Class cls_EMU_Install
             SaveSetting(m_EMU_System.P_CCOF_JUMASXP, m_EMU_System.P_CCOF_AlreTixUpdate, "C401b_Start_Decide_Instal_AlreTixKundenUpdateAll", sOldVersion)
 
 
-            ' This is the same text comparison as in the other IsCurrent functions. The recorded
-            ' version must sort above the installed one for Install_StartAlreTixKundenUpdateAll to
-            ' run.
-            If sOldVersion > sNewVersion Then
+            ' This is the same version comparison as in the other IsCurrent functions. The
+            ' recorded version must be above the installed one for Install_StartAlreTixKundenUpdateAll
+            ' to run. No recorded version counts as current.
+            If sOldVersion <> String.Empty AndAlso New Version(sOldVersion) > New Version(sNewVersion) Then
                 flagcurrent = False
             Else
                 flagcurrent = True
@@ -603,6 +603,9 @@ Public Class cls_EMU_Install
             If m_Attended Then
                 MsgBox("Fehler bei der Installation von AlreTix Net Start Programm")
             End If
+            TheErrorTextBuilder.AppendLine(Now.ToString & " - " & "Probleme  bei Install_StartAlreTixKundenUpdateAll: ")
+            TheErrorTextBuilder.AppendLine(ex.ToString)
+            TheErrorTextBuilder.AppendLine("End Sub  ")
             Return False
         End Try
 
@@ -756,15 +759,16 @@ Public Class cls_EMU_Install
     End Function
 
     ''' <summary>
-    ''' ProcessName carries no ".exe" and is compared with TheName ignoring case. Only the first
-    ''' match is killed, and True is returned at once, so further instances keep running. Exceptions
-    ''' from Kill, such as access denied or a process that has already exited, are not caught here.
+    ''' ProcessName carries no ".exe" and is compared with TheName ignoring case. Every match is
+    ''' killed, and True is returned when there was one. Exceptions from Kill, such as access
+    ''' denied or a process that has already exited, are not caught here.
     ''' </summary>
     Public Function KillProcessRunning(TheName As String) As Boolean
 
         Dim ProcesslistStr As String
         Dim Processlist() As System.Diagnostics.Process
         Dim Process As System.Diagnostics.Process
+        Dim Killed As Boolean = False
 
         Processlist = System.Diagnostics.Process.GetProcesses()
         For Each Process In Processlist
@@ -773,11 +777,11 @@ Public Class cls_EMU_Install
             ProcesslistStr = ProcesslistStr.ToLower
             If ProcesslistStr = TheName.ToLower Then
                 Process.Kill()
-                Return True
+                Killed = True
             End If
 
         Next
-        Return False
+        Return Killed
     End Function
 
 End Class

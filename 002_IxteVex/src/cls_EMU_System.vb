@@ -321,10 +321,8 @@ Public Class cls_EMU_System
         Dim TheNetConnection As New cls_EMU_NetConnection
         Dim TheFileSystem As New cls_EMU_System
         Dim TheSection = P_CAOF_LastInfoUpdate_Ini_SectionName_Global
-        ' An empty SpecialUpdateSicherungPfad is taken as "file not yet set up", and the template
-        ' is written first. This key is later written from the registry setting. If that setting
-        ' is empty, the template step runs again on every call.
-        If TheFileSystem.ReadPrivateProfileString(TheSection, "SpecialUpdateSicherungPfad", TheNetConnection.P_VCOF_Net_Update_IniFile_FPN) = String.Empty Then
+        ' Only a new file gets the template first; an existing one keeps its sections and dates.
+        If Not IO.File.Exists(TheNetConnection.P_VCOF_Net_Update_IniFile_FPN) Then
             CreateInfoIniDatei()
         End If
         Try

@@ -70,7 +70,8 @@ Public Class cls_EMU_SystemDB
                 MyTempBackupfile = "AlretixXP"
             End If
 
-            Dim MyBackupFile As String = GetSetting("JUMASXP", "AlreTixUpdate", "SicherungNacht" + IIf(TheSystem_No < 10, "0", "") + TheSystem_No.ToString, "") + "\" + MyTempBackupfile + ".BAK"
+            Dim MyBackupFile As String = GetSetting("JUMASXP", "AlreTixUpdate", "SicherungNacht" + IIf(TheSystem_No < 10, "0", "") + TheSystem_No.ToString, "")
+            If MyBackupFile <> String.Empty Then MyBackupFile = MyBackupFile + "\" + MyTempBackupfile + ".BAK"
             SaveDatabase(TheActionTextBuilder, TheErrorTextBuilder, TheSystem_No, MyBackupFile, "")
         Catch ex As Exception
             Throw
@@ -85,7 +86,8 @@ Public Class cls_EMU_SystemDB
                 MyTempBackupfile = "AlretixXP"
             End If
 
-            Dim MyBackupFile As String = GetSetting("JUMASXP", "AlreTixUpdate", "SicherungMittag" + IIf(TheSystem_No < 10, "0", "") + TheSystem_No.ToString, "") + "\" + MyTempBackupfile + ".BAK"
+            Dim MyBackupFile As String = GetSetting("JUMASXP", "AlreTixUpdate", "SicherungMittag" + IIf(TheSystem_No < 10, "0", "") + TheSystem_No.ToString, "")
+            If MyBackupFile <> String.Empty Then MyBackupFile = MyBackupFile + "\" + MyTempBackupfile + ".BAK"
 
             SaveDatabase(TheActionTextBuilder, TheErrorTextBuilder, TheSystem_No, MyBackupFile, "")
         Catch ex As Exception
@@ -190,20 +192,20 @@ Public Class cls_EMU_SystemDB
 
     Public Sub CreateClientDBValues(ByRef TheActionTextBuilder As System.Text.StringBuilder, ByRef TheErrorTextBuilder As System.Text.StringBuilder)
         Dim MyI As Integer = 0
-        Try
-            MyI = 1
-            While MyI <= 10
+        MyI = 1
+        While MyI <= 10
+            Try
                 If VCOF_NET_SteuerungenPathNames(MyI) > String.Empty Then
                     CreateSMOConnectionClient(GL_ServerName(MyI), GL_IP(MyI), GL_CatalogName(MyI), MyI)
                     CreateConnectionClient(GL_ServerName(MyI), GL_CatalogName(MyI), MyI)
                 End If
-                MyI += 1
-            End While
-        Catch ex As Exception
-            TheErrorTextBuilder.AppendLine(Now.ToString + " - " + "Probleme  CreateClientDBValues  : ")
-            TheErrorTextBuilder.AppendLine(ex.StackTrace)
-            TheErrorTextBuilder.AppendLine("End CreateClientDBValues System  " & MyI.ToString)
-        End Try
+            Catch ex As Exception
+                TheErrorTextBuilder.AppendLine(Now.ToString + " - " + "Probleme  CreateClientDBValues  : ")
+                TheErrorTextBuilder.AppendLine(ex.StackTrace)
+                TheErrorTextBuilder.AppendLine("End CreateClientDBValues System  " & MyI.ToString)
+            End Try
+            MyI += 1
+        End While
     End Sub
 
 

@@ -246,6 +246,7 @@ Public Class cls_EMU_WebConnection
             '-- neu mit Login aufmachen mit NEUEM SFTP STANDART.
             If cls_SFPTShared.SFTP_Client Is Nothing OrElse cls_SFPTShared.SFTP_Client.IsConnected = False Then
                 cls_SFPTShared.SFTP_Client = New Renci.SshNet.SftpClient("ftp.vendor.example", TheUser, ThePW)
+                AddHandler cls_SFPTShared.SFTP_Client.HostKeyReceived, AddressOf cls_SFPTShared.CheckHostKey
                 Call cls_SFPTShared.SFTP_Client.Connect()
             End If
             '-- die Memory Stream
@@ -254,6 +255,7 @@ Public Class cls_EMU_WebConnection
                 '-- Memory Stream auf Web übertragen.
                 cls_SFPTShared.SFTP_Client.UploadFile(msSource, "/" & m_DestFile(1), True, Nothing)
             Catch ex As Exception
+                Throw
             End Try
 
         Catch ex As Exception
@@ -302,6 +304,7 @@ Public Class cls_EMU_WebConnection
             '-- neu mit Login aufmachen.
             If cls_SFPTShared.SFTP_Client Is Nothing OrElse cls_SFPTShared.SFTP_Client.IsConnected = False Then
                 cls_SFPTShared.SFTP_Client = New Renci.SshNet.SftpClient("ftp.vendor.example", TheUser, ThePW)
+                AddHandler cls_SFPTShared.SFTP_Client.HostKeyReceived, AddressOf cls_SFPTShared.CheckHostKey
                 Call cls_SFPTShared.SFTP_Client.Connect()
             End If
             Try
@@ -310,6 +313,7 @@ Public Class cls_EMU_WebConnection
                 '-- Memory Stream auf Web übertragen.
                 cls_SFPTShared.SFTP_Client.UploadFile(msSource, "/" & m_DestFile(1), True, Nothing)
             Catch ex As Exception
+                Throw
             End Try
 
         Catch ex As Exception
@@ -385,7 +389,7 @@ Public Class cls_EMU_WebConnection
 
 
             Dim m_H_knr As String = m_EMU_System.ReadPrivateProfileString(m_Ap_IniSection, "Hauptkundennummer", m_EMU_Netconnection.P_VCOF_Net_Update_IniFile_FPN)
-            Dim m_UseSSL As Boolean = IIf(m_EMU_System.ReadPrivateProfileString(m_Ap_IniSection, "TransferPerEmail_UseSSL", m_EMU_Netconnection.P_VCOF_Net_Update_IniFile_FPN) = 1, True, False)
+            Dim m_UseSSL As Boolean = IIf(m_EMU_System.ReadPrivateProfileString(m_Ap_IniSection, "TransferPerEmail_UseSSL", m_EMU_Netconnection.P_VCOF_Net_Update_IniFile_FPN) = "1", True, False)
             Dim m_PortNumber As Int32 = Val(m_EMU_System.ReadPrivateProfileString(m_Ap_IniSection, "TransferPerEmail_ThisPortNumber", m_EMU_Netconnection.P_VCOF_Net_Update_IniFile_FPN))
 
             Dim m_from As String = "u" & m_H_knr & "@vendor.example"
@@ -408,7 +412,7 @@ Public Class cls_EMU_WebConnection
             m_SendMessage.IsBodyHtml = False
             m_SmtpClient.EnableSsl = m_UseSSL
             m_SmtpClient.Host = m_SmtpHost
-            m_SmtpClient.Port = m_PortNumber
+            If m_PortNumber > 0 Then m_SmtpClient.Port = m_PortNumber
             m_SmtpClient.DeliveryMethod = Net.Mail.SmtpDeliveryMethod.Network
             m_SmtpClient.UseDefaultCredentials = False
             m_SmtpClient.Credentials = m_NetAutorisation
@@ -421,6 +425,8 @@ Public Class cls_EMU_WebConnection
             m_SendMessage.Attachments.Add(New System.Net.Mail.Attachment(m_LastError_FPN & ".txt"))
 
             m_SmtpClient.Send(m_SendMessage)
+            m_SendMessage.Dispose()
+            m_SmtpClient.Dispose()
             m_EMU_FileSystem.SaveToCurrent(". ", m_LastAction_FPN)
             m_EMU_FileSystem.SaveToCurrent(". ", m_LastError_FPN)
 
@@ -581,6 +587,7 @@ Public Class cls_EMU_WebConnection
             '-- neu mit Login aufmachen.
             If cls_SFPTShared.SFTP_Client Is Nothing OrElse cls_SFPTShared.SFTP_Client.IsConnected = False Then
                 cls_SFPTShared.SFTP_Client = New Renci.SshNet.SftpClient("ftp.vendor.example", TheUser, ThePW)
+                AddHandler cls_SFPTShared.SFTP_Client.HostKeyReceived, AddressOf cls_SFPTShared.CheckHostKey
                 Call cls_SFPTShared.SFTP_Client.Connect()
             End If
 
@@ -782,6 +789,7 @@ Public Class cls_EMU_WebConnection
                             TheListbox.SelectedIndex = TheListbox.Items.Count - 1
                         End If
                         '-- lese von der Datei m_LastAction_WebPFN und schreibe die Daten in m_Action_FPN 
+                        m_ActionResults = String.Empty
                         Read_ProviderFile_Compcrypt_FromWeb(m_LastAction_WebPFN, m_Action_FPN)
                         'Lesen der UpdateDatei.
                         m_ActionResults = My.Computer.FileSystem.ReadAllText(m_Action_FPN, System.Text.Encoding.Default).ToString().Trim()
@@ -803,6 +811,7 @@ Public Class cls_EMU_WebConnection
                             TheListbox.SelectedIndex = TheListbox.Items.Count - 1
                         End If
 
+                        m_ErrorResults = String.Empty
                         Read_ProviderFile_Compcrypt_FromWeb(m_LastError_WebFPN, m_Error_FPN)
                         'Lesen der UpdateDatei.
                         m_ErrorResults = My.Computer.FileSystem.ReadAllText(m_Error_FPN, System.Text.Encoding.Default).ToString().Trim()
@@ -1211,7 +1220,7 @@ Public Class cls_EMU_WebConnection
             .AddIndent = False
             .IndentLevel = 0
             .ShrinkToFit = False
-            .ReadingOrder = Microsoft.Office.Interop.Excel.XlReadingOrder.xlRTL
+            .ReadingOrder = Microsoft.Office.Interop.Excel.XlReadingOrder.xlContext
             .MergeCells = False
         End With
 

@@ -163,7 +163,7 @@ Module mod_Main
     ''' </summary>
     Public Const CAOF_LastInfoUpdate_Ini_KeyName_APUpdate_USER As String = "USER"
 
-    Public Const CPOF_Vorlagen_Base_FP As String = "\\192.168.1.10\Develop\Develop_AlreTix\DefaultSytem\"
+    Public Const CPOF_Vorlagen_Base_FP As String = "\\192.168.1.10\Develop\Develop_AlreTix\DefaultSystem\"
     Public Const CPOF_Vorlagen_FP As String = "\\192.168.1.10\Develop\Develop_AlreTix\DefaultSystem\Vorlagen\"
     Public Const CPOF_AllVorlagen_FPN As String = "\\192.168.1.10\Develop\Develop_AlreTix\Update\Current\StdVorlagen\AllVorlagen.txt"
     Public Const CPOF_AllVorlagen_Negativ_FPN As String = "\\192.168.1.10\Develop\Develop_AlreTix\Update\Current\StdVorlagen\NegativListe\AllVorlagenNegativListe.txt"
@@ -338,7 +338,7 @@ Module mod_Main
     ''' Complete installer paths, where the online variants add ".compcrypt" to the .msi name.
     ''' </summary>
     Public Const CGL_Provider_AllStartUpdate_OffLine_PathName As String = "\\192.168.1.10\Develop\Develop_AlreTix\Update\Current\Progs\ClientAllStartUpdate\StartAlreTixUpdateAllSetup.msi"
-    Public Const CGL_Provider_AllStartUpdateListe_OffLine_PathName As String = "\\192.168.1.10\Develop\Develop_AlreTix\Update\Current\Progs\AlreTixStartService\FileListe.txt"
+    Public Const CGL_Provider_AllStartUpdateListe_OffLine_PathName As String = "\\192.168.1.10\Develop\Develop_AlreTix\Update\Current\Progs\ClientAllStartUpdate\FileListe.txt"
     Public Const CGL_Provider_APUpdate_OnLine_PathName As String = "ftp://www.vendor.example/VendorRoot/JuMaSXP/UpdateAll/RelatingProgs/AP/AlreTixUpdateApSetup.msi.compcrypt"
     Public Const CGL_Provider_AllUpdate_OnLine_PathName As String = "ftp://www.vendor.example/VendorRoot/JuMaSXP/UpdateAll/RelatingProgs/GlobalUpdate/AlreTixUpdateAllSetup.msi.compcrypt"
     Public Const CGL_Provider_AllStartUpdate_OnLine_PathName As String = "ftp://www.vendor.example/VendorRoot/JuMaSXP/UpdateAll/RelatingProgs/StartGlobalUpdate/AlreTixStartUpdateAllSetup.msi.compcrypt"

@@ -44,7 +44,7 @@ Module ModuleMain
             End If
 
         Catch ex As Exception
-
+            MsgBox(ex.Message)
         End Try
 
 
@@ -62,9 +62,12 @@ Module ModuleMain
 
             End If
 
-            Dim lines As String() = versionText.Split(New String() {vbLf}, StringSplitOptions.RemoveEmptyEntries)
+            Dim lines As String() = versionText.Split(vbCrLf.ToCharArray, StringSplitOptions.RemoveEmptyEntries)
 
-            OnlineVersionInfos = lines.ToDictionary(Function(x) x.Split(":"c)(0), Function(x) x.Split(":"c)(1))
+            OnlineVersionInfos = New Dictionary(Of String, String)
+            For Each line As String In lines.Where(Function(x) x.Contains(":"))
+                OnlineVersionInfos(line.Split(":"c)(0)) = line.Split(":"c)(1)
+            Next
         Catch ex As Exception
             OnlineVersionInfos = New Dictionary(Of String, String)
         End Try
@@ -219,7 +222,7 @@ Module ModuleMain
 
             Using regkey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(subkeyName)
 
-                Dim subkeyNames As String() = regkey.GetSubKeyNames()
+                Dim subkeyNames As String() = If(regkey Is Nothing, New String() {}, regkey.GetSubKeyNames())
 
                 Dim Subkey As String
 

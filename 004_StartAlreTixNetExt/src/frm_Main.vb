@@ -426,7 +426,7 @@ Public Class frm_Main
         For Each Proces As Process In proceslist
             If Proces.ProcessName.Contains("OUTLOOK") _
                 Or Proces.ProcessName.Contains("WINWORD") _
-                Or Proces.ProcessName.Contains("JuMaSXP (32 Bit)") _
+                Or Proces.ProcessName.Contains("JuMaSXP") _
                 Or Proces.ProcessName.Contains("Management Software für Anwälte und Notare") Then
                 TheMessage.AppendLine("Bei dem Benutzer " & GetLocalProcessOwner(Proces.Id) & " ist noch das Programm " & Proces.ProcessName & " geöffnet!")
             End If
@@ -746,11 +746,11 @@ Public Class frm_Main
                 Select Case FileToUpdate.Name
                     Case "sqlncli.msi"
                         If System.Environment.Is64BitOperatingSystem = False Then
-                            RegisterListe.AppendLine(FileToUpdate.FullName & " /quiet")
+                            RegisterListe.AppendLine("""" & FileToUpdate.FullName & """ /quiet")
                         End If
                     Case "sqlncli_x64.msi"
                         If System.Environment.Is64BitOperatingSystem Then
-                            RegisterListe.AppendLine(FileToUpdate.FullName & " /quiet")
+                            RegisterListe.AppendLine("""" & FileToUpdate.FullName & """ /quiet")
                         End If
                     Case "AnyDesk.exe"
                     Case "MSWINSCK.OCX", "COMCAT.DLL", "COMDLG32.OCX", "MSCOMCT2.OCX", "MSCOMCTL.OCX", "MSDATGRD.OCX", "MSMAPI32.OCX"

@@ -10,11 +10,18 @@ const { Server, utils: { sftp: { STATUS_CODE, flagsToString } } } = require('ssh
 
 const root = path.resolve(process.argv[2] || '.');
 const port = Number(process.argv[3] || 22);
-const hostKey = crypto.generateKeyPairSync('rsa', {
-  modulusLength: 2048,
-  privateKeyEncoding: { type: 'pkcs1', format: 'pem' },
-  publicKeyEncoding: { type: 'pkcs1', format: 'pem' },
-}).privateKey;
+// The host key is made once a machine and kept, as a real server keeps its own: the client
+// trusts the key of its first connection (setting SftpHostKey) and refuses any other.
+const hostKeyFile = process.env.SFTP_HOST_KEY || '/var/lib/alretix-test-certs/sftp-host-key.pem';
+if (!fs.existsSync(hostKeyFile)) {
+  fs.mkdirSync(path.dirname(hostKeyFile), { recursive: true });
+  fs.writeFileSync(hostKeyFile, crypto.generateKeyPairSync('rsa', {
+    modulusLength: 2048,
+    privateKeyEncoding: { type: 'pkcs1', format: 'pem' },
+    publicKeyEncoding: { type: 'pkcs1', format: 'pem' },
+  }).privateKey, { mode: 0o600 });
+}
+const hostKey = fs.readFileSync(hostKeyFile);
 
 // SFTP paths are taken from the folder's root; nothing outside the folder is reached.
 function local(name) {

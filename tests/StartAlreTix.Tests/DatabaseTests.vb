@@ -103,6 +103,12 @@ Public Class DatabaseTests
         TheRun.Run(Sub() TheTable = New cls_DbGetByStoredProc(New cls_DBDictionary("ID"), "SP_KA11_P1_Kanzlei_LD", 6).StoredProcRead(), 180)
         Assert.Null(TheTable)
         Assert.Equal({"Versuch 1", "Versuch 2", "Versuch 3", "Versuch 4", "Versuch 5", "Versuch 5"}, TheRun.Messages.ToArray)
+        ' The text select tries as often.
+        TheTable = New DataTable
+        Dim TheTextRun As New MainFormRun
+        TheTextRun.Run(Sub() TheTable = New cls_DbGetTextSelect("select 1", 6).TextSelectRead(), 180)
+        Assert.Null(TheTable)
+        Assert.Equal({"Versuch 1", "Versuch 2", "Versuch 3", "Versuch 4", "Versuch 5", "Versuch 5"}, TheTextRun.Messages.ToArray)
     End Sub
     <Fact>
     Public Sub TheBackupsLieWhereTheSettingsSayAndRestoreBringsBackTheRowsOfTheUpdateBackup()
@@ -111,13 +117,19 @@ Public Class DatabaseTests
         File.WriteAllText(TheDsn, "[ODBC]" & vbCrLf & "SERVER=ServerHost01" & vbCrLf & "Database=" & SqlServerStandIn.Database & vbCrLf)
         File.WriteAllText(TheIni, "[Paths]" & vbCrLf & "FileDSN=" & TheDsn & vbCrLf & "Datenbanken=" & m_Folder & vbCrLf)
         SaveSetting("JUMASXP", "AlreTixUpdate", "System03jxp", TheIni)
+        ' System 2's server can't be reached: system 3 is still connected.
+        File.WriteAllText(TheDsn & "2", "[ODBC]" & vbCrLf & "SERVER=127.0.0.1,1" & vbCrLf & "Database=Fehlt" & vbCrLf)
+        File.WriteAllText(TheIni & "2", "[Paths]" & vbCrLf & "FileDSN=" & TheDsn & "2" & vbCrLf & "Datenbanken=" & m_Folder & vbCrLf)
+        SaveSetting("JUMASXP", "AlreTixUpdate", "System02jxp", TheIni & "2")
         SaveSetting("JUMASXP", "AlreTixUpdate", "SicherungNacht03", m_Folder)
         SaveSetting("JUMASXP", "AlreTixUpdate", "SicherungNachtDatei03", "Nacht")
         Call New IxteVex.cls_EMU_NetConnection().KundenDaten()
         Dim TheDB As New IxteVex.cls_EMU_SystemDB
         Dim TheAction As New Text.StringBuilder, TheError As New Text.StringBuilder
 
-        TheDB.CreateClientDBValues(TheAction, TheError)
+        Dim TheConnectErrors As New Text.StringBuilder
+        TheDB.CreateClientDBValues(TheAction, TheConnectErrors)
+        Assert.Contains("End CreateClientDBValues System  2", TheConnectErrors.ToString)
         TheDB.SaveDatabaseNacht(TheAction, TheError, 3)
         TheDB.SaveDatabase(TheAction, TheError, 3, m_Folder & "\Voll.BAK", m_Folder & "\Log.BAK")
         TheDB.SaveDatabaseForUpdate(TheAction, TheError, 3)

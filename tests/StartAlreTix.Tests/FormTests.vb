@@ -36,15 +36,19 @@ Public Class FormTests
     <Fact>
     Public Sub FillTheContainerFollowsTheTagsFormatsAndNullRules()
         Dim TheTable As New DataTable
-        For Each TheColumn In {"Name", "Name_F", "Name_L", "Bemerkung", "Notiz", "Leer"}
+        For Each TheColumn In {"Name", "Name_F", "Name_L", "Bemerkung", "Notiz", "Leer", "Ort", "Ort_L"}
             TheTable.Columns.Add(TheColumn)
         Next
         TheTable.Columns.Add("Betrag", GetType(Decimal))
         TheTable.Columns.Add("Bezahlt", GetType(Boolean))
         TheTable.Columns.Add("Datum", GetType(Date))
-        TheTable.Rows.Add("Kanzlei", "FD", "RED", DBNull.Value, DBNull.Value, DBNull.Value, 1234.5D, True, DBNull.Value)
+        TheTable.Rows.Add("Kanzlei", "FD", "RED", DBNull.Value, DBNull.Value, DBNull.Value, "Bonn", DBNull.Value, 1234.5D, True, DBNull.Value)
         Dim lblName As New Label With {.Name = "lblName"}
         Dim txtName As New TextBox With {.Tag = "R;Text;Name;String;FEV;COLOR;L;lblName"}
+        ' The label's name before the R marker; a colour column without a value gives black.
+        Dim lblOrt As New Label With {.Name = "lblOrt", .ForeColor = Color.Red}
+        Dim txtOrt As New TextBox With {.Tag = "L;lblOrt;R;Text;Ort;String"}
+        Dim txtOrtFarbe As New TextBox With {.Tag = "R;Text;Ort;String;-;COLOR;L;lblOrt"}
         Dim lblBetrag As New Label With {.Tag = "R;Text;Betrag;N2"}
         Dim chkBezahlt As New CheckBox With {.Tag = "R;Checked;Bezahlt"}
         Dim dtpDatum As New DateTimePicker With {.ShowCheckBox = True, .Checked = True, .Tag = "R;Value;Datum"}
@@ -53,21 +57,23 @@ Public Class FormTests
         Dim pnlNotiz As New Panel With {.Tag = "R;NIX;Notiz;String;NULLV"}
         Dim grpLeer As New GroupBox With {.Tag = "R;NIX;Leer;String;NULLE"}
         Dim tsLeiste As New ToolStrip
+        Dim tslNotiz As New ToolStripLabel With {.Tag = "R;Text;Notiz;String"}
         Dim tslName As New ToolStripLabel With {.Tag = "R;Text;Name;String"}
         Dim tsbBemerkung As New ToolStripButton With {.Text = "alt", .Tag = "R;Text;Bemerkung;String;NULLV"}
-        tsLeiste.Items.AddRange({tslName, tsbBemerkung})
+        tsLeiste.Items.AddRange({tslNotiz, tslName, tsbBemerkung})
         pnlNotiz.Controls.Add(New Label With {.Tag = "R;Text;Name;String"})
         Dim TheSeen As New List(Of Object)
 
-        OnForm({lblName, txtName, lblBetrag, chkBezahlt, dtpDatum, btnBemerkung, btnLeer, pnlNotiz, grpLeer, tsLeiste},
+        OnForm({lblName, txtName, lblOrt, txtOrt, txtOrtFarbe, lblBetrag, chkBezahlt, dtpDatum, btnBemerkung, btnLeer, pnlNotiz, grpLeer, tsLeiste},
                Sub(f)
                    Call New cls_FillControlsFromDB().FillTheContainer(f, TheTable)
-                   TheSeen.AddRange({txtName.Text, txtName.Enabled, lblName.ForeColor, lblBetrag.Text, chkBezahlt.Checked, dtpDatum.Checked,
+                   TheSeen.AddRange({txtName.Text, txtName.Enabled, lblName.ForeColor, txtOrt.Text, txtOrtFarbe.Text, lblOrt.ForeColor, lblBetrag.Text, chkBezahlt.Checked, dtpDatum.Checked,
                                      btnBemerkung.Visible, btnLeer.Text, pnlNotiz.Visible, pnlNotiz.Controls(0).Text, grpLeer.Enabled, tslName.Text, tsbBemerkung.Visible})
                End Sub)
 
-        Assert.Equal({"Kanzlei", False, Color.Red, "1.234,50", True, False, False, "", False, "Kanzlei", False, "Kanzlei", False}, TheSeen.ToArray)
-        Assert.Empty(m_Run.Messages)
+        Assert.Equal({"Kanzlei", False, Color.Red, "Bonn", "Bonn", Color.Black, "1.234,50", True, False, False, "", False, "Kanzlei", False, "Kanzlei", False}, TheSeen.ToArray)
+        ' Only the tool strip label whose String field is null reports its error; the items after it are filled.
+        Assert.Contains("FillAllToolstripItems", Assert.Single(m_Run.Messages))
     End Sub
 
     ''' <summary>
@@ -78,15 +84,16 @@ Public Class FormTests
     Public Sub ControlsFillBindsTheProceduresRowAndMarksTheLoadedValue()
         Dim txtKunde As New TextBox With {.Tag = "R;Text;Kunde;;NULLN;W"}
         Dim lblStatus As New Label With {.Tag = "R;Text;Status;;NULLN"}
+        Dim txtNotiz As New TextBox With {.Tag = "R;Text;Notiz;;NULLN;W"}
         Dim TheSeen As New List(Of Object)
 
-        OnForm({txtKunde, lblStatus},
+        OnForm({txtKunde, lblStatus, txtNotiz},
                Sub(f)
                    Call New cls_FillControlsFromDB(1, "SP_Auftrag_LD", "ID", c_Ref).Controls_Fill(f, "Arial", 9)
-                   TheSeen.AddRange({txtKunde.Text, txtKunde.Tag, lblStatus.Text, lblStatus.Tag, txtKunde.Font.Size})
+                   TheSeen.AddRange({txtKunde.Text, txtKunde.Tag, lblStatus.Text, lblStatus.Tag, txtKunde.Font.Size, txtNotiz.Tag})
                End Sub)
 
-        Assert.Equal({"Kanzlei Berg", "D;Kanzlei Berg;R;Text;Kunde;;NULLN;W", "offen", "R;Text;Status;;NULLN", 9.0F}, TheSeen.ToArray)
+        Assert.Equal({"Kanzlei Berg", "D;Kanzlei Berg;R;Text;Kunde;;NULLN;W", "offen", "R;Text;Status;;NULLN", 9.0F, "D;;R;Text;Notiz;;NULLN;W"}, TheSeen.ToArray)
         Assert.Equal(1, txtKunde.DataBindings.Count)
     End Sub
 
@@ -99,21 +106,28 @@ Public Class FormTests
         Dim chkBezahlt As New CheckBox With {.Checked = True, .Tag = "W;CHECK;Auftrag;Bezahlt;Wahl"}
         Dim cboStatus As New ComboBox With {.Tag = "W;CB;Auftrag;Status;String"}
         Dim dtpDatum As New DateTimePicker With {.ShowCheckBox = True, .Checked = False, .Tag = "W;DTP;Auftrag;Datum;Datum"}
+        ' The procedure gives the value back in capitals: the combo box selects that item.
+        Dim TheWerte As New DataTable
+        TheWerte.Columns.Add("Wert")
+        TheWerte.Rows.Add("offen")
+        TheWerte.Rows.Add("OFFEN")
+        Dim cboNotiz As New ComboBox With {.DataSource = TheWerte, .ValueMember = "Wert", .DisplayMember = "Wert", .Tag = "W;CB;Auftrag;Notiz;String"}
         Dim TheColor As String = ""
         Dim TheSeen As New List(Of Object)
 
-        OnForm({lblKunde, txtKunde, rbOffen, rbErledigt, chkBezahlt, cboStatus, dtpDatum},
+        OnForm({lblKunde, txtKunde, rbOffen, rbErledigt, chkBezahlt, cboStatus, cboNotiz, dtpDatum},
                Sub(f)
-                   For Each TheControl As Control In {txtKunde, rbOffen, rbErledigt, chkBezahlt, cboStatus}
+                   cboNotiz.SelectedIndex = 0
+                   For Each TheControl As Control In {txtKunde, rbOffen, rbErledigt, chkBezahlt, cboStatus, cboNotiz}
                        Call New cls_FillDBFromControls(TheControl, 2, c_Ref, "frm_Test", "Speichern", 0).SaveToDB(TheColor)
                    Next
-                   TheSeen.AddRange({txtKunde.Text, lblKunde.ForeColor, TheColor})
+                   TheSeen.AddRange({txtKunde.Text, lblKunde.ForeColor, TheColor, cboNotiz.SelectedIndex})
                    Call New cls_FillDBFromControls(dtpDatum, 2, c_Ref, "frm_Test", "Speichern", 0).SaveToDB(TheColor)
                    TheSeen.Add(TheColor)
                End Sub)
 
-        Assert.Equal({"KANZLEI TAL", Color.Black, "BLACK", "RED"}, TheSeen.ToArray)
-        Assert.Equal({"Kanzlei Tal", "erledigt", True}, {ReadBack("Kunde", 2), ReadBack("Status", 2), ReadBack("Bezahlt", 2)})
+        Assert.Equal({"KANZLEI TAL", Color.Black, "BLACK", 1, "RED"}, TheSeen.ToArray)
+        Assert.Equal({"Kanzlei Tal", "erledigt", True, "offen"}, {ReadBack("Kunde", 2), ReadBack("Status", 2), ReadBack("Bezahlt", 2), ReadBack("Notiz", 2)})
         Assert.Equal({"leer: Datum"}, m_Run.Messages.ToArray)
     End Sub
 
@@ -150,7 +164,7 @@ Public Class FormTests
                    TheSeen.AddRange(grdListe.Rows.Cast(Of DataGridViewRow).Take(3).Select(Function(r) r.DefaultCellStyle.BackColor.Name))
                End Sub)
 
-        Assert.Equal({"Kunde||MiddleLeft|100", "Betrag|#,##0.00|MiddleRight|100", "Anzahl|#|MiddleRight|100", "Anteil|#0.00|MiddleRight|100",
+        Assert.Equal({"Nr||NotSet|100", "Kunde||MiddleLeft|100", "Betrag|#,##0.00|MiddleRight|100", "Anzahl|#|MiddleRight|100", "Anteil|#0.00|MiddleRight|100",
                       "Datum|dd.MM.yyyy|MiddleRight|100", "AliceBlue", "0", "AliceBlue"}, TheSeen.ToArray)
         Assert.Empty(m_Run.Messages)
     End Sub
@@ -178,6 +192,9 @@ Public Class FormTests
             For i = 0 To 1
                 Call New cls_DrawListbox(lstKunden, New DrawItemEventArgs(TheListGraphics, lstKunden.Font, New Rectangle(0, i * 20, 100, 20), i, DrawItemState.None), TheTable, "Kunde").Draw()
             Next
+            ' An empty table draws nothing and reports no error.
+            m_Run.Run(Sub() Call New cls_DrawListbox(lstKunden, New DrawItemEventArgs(TheListGraphics, lstKunden.Font, New Rectangle(0, 0, 100, 20), 0, DrawItemState.None), TheTable.Clone, "Kunde").Draw())
+            Assert.Empty(m_Run.Messages)
         End Using
 
         Assert.Equal({"pnlKopfDownShadow", "pnlKopfRightShadow"}, pnlKopf.Controls.Cast(Of Control).Select(Function(c) c.Name).OrderBy(Function(n) n).ToArray)
@@ -193,7 +210,8 @@ Public Class FormTests
 
         Assert.Equal(#2/29/2016#, TheDatum.TrySetDatum(TheStart, "29", "2", "2016"))
         Assert.Equal(TheStart, TheDatum.TrySetDatum(TheStart, "30", "2", "2016"))
-        Assert.Equal(TheStart, TheDatum.TrySetDatum(TheStart, "1", "1", "2021"))
+        Assert.Equal(New Date(Now.Year, 1, 5), TheDatum.TrySetDatum(TheStart, "5", "1", CStr(Now.Year)))
+        Assert.Equal(TheStart, TheDatum.TrySetDatum(TheStart, "1", "1", CStr(Now.Year + 1)))
         Assert.Equal(TheStart, TheDatum.TrySetDatum(TheStart, "1", "13", "2016"))
         Assert.Equal(TheStart, TheDatum.TrySetDatum(TheStart, "x", "1", "2016"))
         Assert.Equal(#2/29/2016#, TheDatum.TrySetDatum(TheStart, 31, 2, 2016))

@@ -37,6 +37,22 @@ Public Class InstallTests
     End Sub
 
     <Fact>
+    Public Sub AClientMsiInAFolderWithASpaceIsInstalledQuietly()
+        Dim TheStation As New Workstation()
+        TheStation.WriteServer()
+        TheStation.WriteList(TheStation.Install, "FileListeInstall.txt", "sqlncli_x64.msi", "AlreTixXp.exe")
+        TheStation.WriteProgram(Path.Combine(TheStation.Install, "sqlncli_x64.msi"), "msi.log")
+        TheStation.WriteProgram(Path.Combine(TheStation.Install, "AlreTixXp.exe"), "AlreTixXp.log")
+        SaveSetting("JUMASXP", "PfadDefinition", "SoftwareApp", Path.Combine(TheStation.Root, "Arbeits Platz"))
+
+        Dim TheRun As New MainFormRun
+        TheRun.Run()
+
+        Assert.Empty(TheRun.Messages)
+        Assert.Equal("started /quiet", TheStation.WaitForLog("msi.log").Trim)
+    End Sub
+
+    <Fact>
     Public Sub UpdateInstallationRunsRegisterUpdateWithTheRegisterList()
         Dim TheStation As New Workstation()
         TheStation.WriteServer()

@@ -49,10 +49,10 @@ Public Class IxteVexRuleTests
         Assert.Equal({"a.dll", "b.dll", "c.dll"}, TheNet.Get_NegativListe(TheList))
     End Sub
 
-    <Fact>
-    Public Sub WhenTheUploadUnderTheCustomerNumberFailsTheReportGoesTo999997()
+    <Theory, InlineData(False), InlineData(True)>
+    Public Sub WhenTheUploadUnderTheCustomerNumberFailsTheReportGoesTo999997(ByVal TheWithSftp As Boolean)
         cls_EMU_WebConnection.KillSftpClient()
-        Using TheServers As New StandInServers(False)
+        Using TheServers As New StandInServers(TheWithSftp)
             Dim TheBase = Directory.CreateDirectory(Path.Combine(TheServers.Root, "Kunde", "Berichte")).Parent.FullName
             SaveSetting("JUMASXP", "AlreTixUpdate", "SpecialUpdateSicherungPfad", TheBase)
             File.WriteAllText(Path.Combine(TheBase, "Berichte", "AlreTixKundenUpdateAll.ini"), "[Global]" & vbCrLf & "SaveForEmail=0" & vbCrLf)
@@ -62,6 +62,20 @@ Public Class IxteVexRuleTests
             Assert.True(File.Exists(Path.Combine(TheServers.Server, "RelatingClients", "999997", "Info.compcrypt")))
             Assert.False(Directory.Exists(Path.Combine(TheServers.Server, "RelatingClients", "999999")))
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub IsCurrentComparesTheVersionsByTheirNumbers()
+        Dim TheBase = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "alretix-" & Guid.NewGuid.ToString("N"), "Berichte")).Parent.FullName
+        SaveSetting("JUMASXP", "AlreTixUpdate", "SpecialUpdateSicherungPfad", TheBase)
+        Dim TheNet As New cls_EMU_NetConnection
+        Directory.CreateDirectory(Path.GetDirectoryName(TheNet.P_VCOF_NET_AppExeStandardTextPrepareExe))
+        ' xunit.core.dll carries the file version 2.9.3.
+        File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "xunit.core.dll"), TheNet.P_VCOF_NET_AppExeStandardTextPrepareExe)
+        For Each TheCase In {New With {.Recorded = "2.10.0", .Current = False}, New With {.Recorded = "2.9.3", .Current = True}, New With {.Recorded = "", .Current = True}}
+            File.WriteAllText(TheNet.P_VCOF_NET_Services_FPN, "[Service]" & vbCrLf & "LastVersionStandardTextPrepare=" & TheCase.Recorded & vbCrLf)
+            Assert.Equal(TheCase.Current, New cls_EMU_Install().IsCurrent_StandardTextPrepare())
+        Next
     End Sub
 
     <Fact>
@@ -75,6 +89,7 @@ Public Class IxteVexRuleTests
             Assert.Equal(Path.Combine(Path.Combine("Z:", "Kunden"), "a.txt"), TheFiles.GetLocalPath("\\server\daten\Kunden\a.txt"), ignoreCase:=True)
             Assert.Equal("\\andere\freigabe\a.txt", TheFiles.GetLocalPath("\\andere\freigabe\a.txt"))
             Assert.Equal("/lokal/a.txt", TheFiles.GetLocalPath("/lokal/a.txt"))
+            Assert.Equal("Z:" & Path.DirectorySeparatorChar, TheFiles.GetLocalPath("\\server\daten"), ignoreCase:=True)
         Finally
             Registry.CurrentUser.DeleteSubKeyTree("Network", False)
         End Try

@@ -50,6 +50,31 @@ Public Class IxteVexTests
     End Sub
 
     <Fact>
+    Public Sub AnExistingReportIniKeepsItsWorkstationSections()
+        File.WriteAllText(m_Ini, "[Arbeitsplatz001122334455]" & vbCrLf & "USER=anna" & vbCrLf)
+        Run(Sub() m_System.WriteAllGlobalSystemInfos())
+        Assert.Equal("anna", m_System.ReadPrivateProfileString("Arbeitsplatz001122334455", "USER", m_Ini))
+        Assert.Equal("999999", m_System.ReadPrivateProfileString("Global", "Hauptkundennummer", m_Ini))
+    End Sub
+
+    <Fact>
+    Public Sub TheSftpServerIsTrustedOnlyWithTheHostKeyOfTheFirstConnection()
+        cls_EMU_WebConnection.KillSftpClient()
+        Dim TheFile = Path.Combine(m_Base, "a.txt")
+        File.WriteAllText(TheFile, "a")
+        Dim TheWeb As New cls_EMU_WebConnection(False)
+        TheWeb.Save_ClientFile_CompCrypt_ToWeb(TheFile, "ftp://www.vendor.example/RelatingClients/999999/a.compcrypt")
+        Assert.True(cls_SFPTShared.SFTP_Client.IsConnected)
+        Assert.NotEqual("", GetSetting("JUMASXP", "AlreTixUpdate", "SftpHostKey"))
+
+        cls_EMU_WebConnection.KillSftpClient()
+        SaveSetting("JUMASXP", "AlreTixUpdate", "SftpHostKey", Convert.ToBase64String({1, 2, 3}))
+        Assert.ThrowsAny(Of Exception)(Sub() TheWeb.Save_ClientFile_CompCrypt_ToWeb(TheFile, "ftp://www.vendor.example/RelatingClients/fehlt/a.compcrypt"))
+        Assert.False(cls_SFPTShared.SFTP_Client.IsConnected)
+        cls_EMU_WebConnection.KillSftpClient()
+    End Sub
+
+    <Fact>
     Public Sub ASavedFileIsReadBackByteForByte()
         Dim TheOriginal = Path.Combine(m_Base, "daten.bin")
         Dim TheBytes(70000) As Byte
@@ -80,7 +105,8 @@ Public Class IxteVexTests
     Public Sub TheEmailTransferSendsTheThreeReportsOncePerDayFromSixteenOn()
         Dim TheNet As New cls_EMU_NetConnection
         TheNet.SaveActionAndErrorToCurrent(New StringBuilder("Aktion"), New StringBuilder("Fehler"))
-        File.WriteAllText(m_Ini, "[Global]" & vbCrLf & "Hauptkundennummer=4711" & vbCrLf & "TransferPerEmail=J" & vbCrLf & "TransferPerEmail_ThisPortNumber=587" & vbCrLf & "TransferPerEmail_UseSSL=0" & vbCrLf & "SaveForEmail=7" & vbCrLf)
+        ' Without port and SSL keys: SMTP's own port 25, no SSL.
+        File.WriteAllText(m_Ini, "[Global]" & vbCrLf & "Hauptkundennummer=4711" & vbCrLf & "TransferPerEmail=J" & vbCrLf & "SaveForEmail=7" & vbCrLf)
         Dim TheMailsBefore = Directory.GetFiles(m_Servers.Mails).Length
         Run(Sub() m_System.WriteAllGlobalSystemInfos_WriteToWeb())
         Assert.Equal(TheMailsBefore, Directory.GetFiles(m_Servers.Mails).Length)

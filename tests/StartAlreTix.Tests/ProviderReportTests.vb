@@ -56,6 +56,9 @@ Public Class ProviderReportTests
         Dim TheGlobal = "[Global]" & vbCrLf & "UpdateTyp=0" & vbCrLf & "SaveTyp=0" & vbCrLf & "[ArbeitsplatzDummy]" & vbCrLf & "USER=" & vbCrLf
         WriteCustomer("10001", TheGlobal & System(1, -1, 0) & Workstation("001122334455", -0.5), "")
         WriteCustomer("10002", TheGlobal & System(1, -1, 0) & System(2, -72, -72) & Workstation("66778899AABB", -120), "")
+        ' 10003's action report is missing on the server.
+        WriteCustomer("10003", TheGlobal & System(1, -1, 0), "")
+        File.Delete(Path.Combine(m_Servers.Server, "RelatingClients", "10003", "LastActionUpdate.compcrypt"))
         Dim TheOld = Path.Combine(c_Service, "10001_Kanzlei", "alt.txt")
         File.WriteAllText(TheOld, "alt")
         File.SetLastWriteTime(TheOld, m_Now.AddDays(-11))
@@ -81,7 +84,10 @@ Public Class ProviderReportTests
         Assert.Equal({"10002_Kanzlei", "1", Red, Yellow}, {Cell(6, 1).Text, Cell(6, 3).Text, Cell(6, 16).Colour, Cell(6, 1).Colour})
         ' 10002 system 2: late update and late night backup: both red, the customer red.
         Assert.Equal({"2", Red, Red, Red}, {Cell(7, 3).Text, Cell(7, 9).Colour, Cell(7, 11).Colour, Cell(7, 1).Colour})
-        Assert.Equal(3, TheCells.Keys.Select(Function(k) k.Split("/"c)(0)).Where(Function(r) CInt(r) >= 5).Distinct.Count)
+        ' 10003: no action report, so no "X" of the customer before it.
+        Dim TheRow = Enumerable.Range(5, 4).Single(Function(r) Cell(r, 1).Text = "10003_Kanzlei")
+        Assert.Equal("N", Cell(TheRow, 5).Text)
+        Assert.Equal(4, TheCells.Keys.Select(Function(k) k.Split("/"c)(0)).Where(Function(r) CInt(r) >= 5).Distinct.Count)
 
         Assert.False(File.Exists(TheOld))
         Assert.True(File.Exists(Path.Combine(c_Service, "ServiceBacks", "Muster_ServiceBackLast.xlsx")))

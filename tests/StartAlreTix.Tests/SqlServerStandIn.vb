@@ -43,9 +43,9 @@ create function SP_KA50_P1_SAVE14(FrameName varchar, SubFuncName varchar, IDOfAn
 create function SP_Auftrag_SAVE14(ID int, ColName varchar, TypeName varchar, Value varchar) returns table (""Status"" int)
   language plpgsql as $$ begin
   execute format('update Auftrag set %s = %L where ID = %s', ColName, Value, SP_Auftrag_SAVE14.ID); return query select 7; end $$;
-create function SP_Auftraege_Liste(Anzahl int) returns table (""STR_Kunde"" varchar, ""CUR_Betrag"" numeric, ""INT_Anzahl"" int,
+create function SP_Auftraege_Liste(Anzahl int) returns table (""Nr"" int, ""STR_Kunde"" varchar, ""CUR_Betrag"" numeric, ""INT_Anzahl"" int,
   ""PRZ_Anteil"" numeric, ""DAT_Datum"" timestamp) language sql as $$
-  select Kunde || n, Betrag, n, 12.5, '2026-03-01'::timestamp from Auftrag, generate_series(1, Anzahl) n where ID = 1 order by n $$;"
+  select n, Kunde || n, Betrag, n, 12.5, '2026-03-01'::timestamp from Auftrag, generate_series(1, Anzahl) n where ID = 1 order by n $$;"
 
     Public Sub New()
         Using TheConnection As New SqlConnection("Data Source=ServerHost01;Initial Catalog=master;User ID=sa;Password=Test")

@@ -24,7 +24,7 @@ Public Class StandInServers
         If TheWithSftp Then m_Servers.Add(Start("sftp-server", """" & Server & """ 22"))
         m_Servers.Add(Start("ftp-server", """" & Server & """ 21"))
         m_Servers.Add(Start("update-server", """" & Server & """ 443 80"))
-        m_Servers.Add(Start("smtp-server", """" & Mails & """ 587"))
+        m_Servers.Add(Start("smtp-server", """" & Mails & """ 25"))
     End Sub
 
     ''' <summary>Starts stubs/TheStandIn/server.js with TheArguments and waits until it listens.</summary>

@@ -76,17 +76,21 @@ Public Class StartFlowTests
         TheStation.WriteServer()
         SaveSetting("JUMASXP", "PfadDefinition", "IsTerminalServerConnected", "J")
         SaveSetting("JUMASXP", "PfadDefinition", "IsTerminalServerUpdatePC", "J")
-        Dim TheWord = Path.Combine(TheStation.Root, "WINWORD")
+        Dim TheWord = Path.Combine(TheStation.Root, "WINWORD"), TheApp = Path.Combine(TheStation.Root, "JuMaSXP")
         File.Copy("/bin/sleep", TheWord)
-        Process.Start("chmod", "+x """ & TheWord & """").WaitForExit()
-        Using TheWordProcess = Process.Start(TheWord, "60")
+        File.Copy("/bin/sleep", TheApp)
+        Process.Start("chmod", "+x """ & TheWord & """ """ & TheApp & """").WaitForExit()
+        Using TheWordProcess = Process.Start(TheWord, "60"), TheAppProcess = Process.Start(TheApp, "60")
             Try
                 Dim TheRun As New MainFormRun With {.Answer = Function(m) "Cancel"}
                 TheRun.Run()
-                Assert.Contains("noch das Programm WINWORD", Assert.Single(TheRun.Messages, Function(m) m.Contains("WINWORD")))
+                Dim TheMessage = Assert.Single(TheRun.Messages, Function(m) m.Contains("WINWORD"))
+                Assert.Contains("noch das Programm WINWORD", TheMessage)
+                Assert.Contains("noch das Programm JuMaSXP", TheMessage)
                 Assert.False(File.Exists(Path.Combine(TheStation.SoftwareApp, "a.txt")))
             Finally
                 TheWordProcess.Kill()
+                TheAppProcess.Kill()
             End Try
         End Using
         Dim TheSecondRun As New MainFormRun
