@@ -180,6 +180,8 @@ Module Program
     ''' </summary>
     Private Function ProviderReport() As String
         Dim TheService = "/192.168.1.10/develop/Develop_AlreTix/Update/Current/Service"
+        ' Only this example's customers: each customer folder on the share has its folder on the server.
+        If Directory.Exists(TheService) Then Directory.Delete(TheService, True)
         Directory.CreateDirectory(Path.Combine(TheService, "ServiceBacks", "Service_bearbeitet"))
         If Not Directory.Exists("/192.168.1.10/Develop") Then Process.Start("ln", "-s develop /192.168.1.10/Develop").WaitForExit()
         File.WriteAllText(Path.Combine(TheService, "ServiceBacks", "Muster_ServiceBackLast.xlsx"), "Vorlage")
