@@ -286,7 +286,6 @@ Public Class cls_FillControlsFromDB
             Dim X As Integer = Fehler.PresentFrameErrors()
         End Try
     End Sub
-    '16_3 STOP
     Public Sub FillAllToolstripItems(ByVal TheContainer As ToolStrip, ByVal TheDataTable As DataTable)
         Dim FR As ToolStripItem = Nothing
         Dim ArrayTag() As String
@@ -375,7 +374,6 @@ Public Class cls_FillControlsFromDB
             End Try
         Next
     End Sub
-    '16_3 START
     Private Function GetIndexOf(ByVal TheChar As String, ByVal TheString() As String) As Integer
         Dim i As Int16
         ' Returns the first field that equals the marker exactly. A tag field placed before the
@@ -388,7 +386,6 @@ Public Class cls_FillControlsFromDB
         Next
         GetIndexOf = -1
     End Function
-    '16_3 STOP
     Private Function FindControl(ByVal TheControl As Control, ByVal TheString() As String) As Control
         Dim ControlToReturn As Control = Nothing
         Dim i As Integer
@@ -419,7 +416,6 @@ Public Class cls_FillControlsFromDB
         End If
     End Sub
 
-    '19_1_Start
     Public Sub Controls_Fill(TheContainer As Object, TheSchrift As String, TheSchriftGrösse As Double)
         Try
 
@@ -557,5 +553,4 @@ Public Class cls_FillControlsFromDB
             End Try
         Next
     End Sub
-    '19_1_End
 End Class
