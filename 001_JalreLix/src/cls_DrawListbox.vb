@@ -56,7 +56,7 @@ Public Class cls_DrawListbox
         Catch ex As Exception
 
             Dim ClsError As New cls_Error("cls_DrawListbox", "Draw", ex)
-            Dim ErrNum As Integer = ClsError.PresentFrameErrors()
+            ClsError.PresentFrameErrors()
 
         End Try
 

@@ -104,7 +104,7 @@ Public Class cls_FilesFromDB
         Catch ex As Exception
             ' The error is shown to the user, and the function still returns 0.
             Dim ErrorClass As New cls_Error("cls_FilesFromDB", "ShowInfoPDFFromDB", ex)
-            Dim ErrorAusgabe As Integer = ErrorClass.PresentFrameErrors()
+            ErrorClass.PresentFrameErrors()
         End Try
         Return 0
     End Function

@@ -116,7 +116,7 @@ Public Class cls_FillControlsFromDB
                 ' Errors are reported per control and the loop goes on with the next one. The
                 ' Controls_Fill path rethrows instead.
                 Dim Fehler As New cls_Error(m_ClassName, "FillAllContainer", ex)
-                Dim X As Integer = Fehler.PresentFrameErrors()
+                Fehler.PresentFrameErrors()
             End Try
         Next
     End Sub
@@ -283,7 +283,7 @@ Public Class cls_FillControlsFromDB
             End If
         Catch ex As Exception
             Dim Fehler As New cls_Error(m_ClassName, "FillAllControls", ex)
-            Dim X As Integer = Fehler.PresentFrameErrors()
+            Fehler.PresentFrameErrors()
         End Try
     End Sub
     Public Sub FillAllToolstripItems(ByVal TheContainer As ToolStrip, ByVal TheDataTable As DataTable)
@@ -370,7 +370,7 @@ Public Class cls_FillControlsFromDB
                 End If
             Catch ex As Exception
                 Dim Fehler As New cls_Error(m_ClassName, "FillAllToolstripItems", ex)
-                Dim X As Integer = Fehler.PresentFrameErrors()
+                Fehler.PresentFrameErrors()
             End Try
         Next
     End Sub

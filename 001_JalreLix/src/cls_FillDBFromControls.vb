@@ -177,7 +177,7 @@ Public Class cls_FillDBFromControls
 
             Catch ex As Exception
                 Dim ClsError As New cls_Error(m_ClassName, "SaveToDB", ex)
-                Dim ErrNum As Integer = ClsError.PresentFrameErrors()
+                ClsError.PresentFrameErrors()
                 Return 0
 
             End Try

@@ -120,7 +120,7 @@ Public Class cls_FillDataGridView
         Catch ex As Exception
             ' The error is reported but not rethrown, so the grid may be left partly formatted.
             Dim ClsError As New cls_Error(TheDataGridview.Name, "FormatDataGridViews", ex)
-            Dim ErrNum As Integer = ClsError.PresentFrameErrors()
+            ClsError.PresentFrameErrors()
         End Try
     End Sub
 
