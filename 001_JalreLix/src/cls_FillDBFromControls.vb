@@ -48,8 +48,8 @@ Public Class cls_FillDBFromControls
 
     Function SaveToDB(ByRef TheLabelColor As String) As Integer
 
-        Dim TestValue, WDscr As Integer
-        Dim [ParamArray]() As String
+        Dim INDEXW, INDEXV As Integer
+        Dim ArrayTag() As String
         Dim RetDataTable As DataTable
         Dim RowData As Object
 
@@ -61,55 +61,55 @@ Public Class cls_FillDBFromControls
                 ' Tag layout: "W;<kind>;<table>;<column>;<type>". An optional "V;<value>" holds
                 ' the radio-button value and an optional "L;<label name>" names the label to
                 ' colour.
-                [ParamArray] = m_ControlTag.Split(";")
-                TestValue = GetIndexOf("W", [ParamArray])
-                WDscr = GetIndexOf("V", [ParamArray])
+                ArrayTag = m_ControlTag.Split(";")
+                INDEXW = GetIndexOf("W", ArrayTag)
+                INDEXV = GetIndexOf("V", ArrayTag)
 
-                If TestValue > -1 Then
+                If INDEXW > -1 Then
 
-                    Dim TestDict As New cls_DBDictionary(8)
-                    TestDict.Add("FrameName", m_FrameName)
-                    TestDict.Add("SubFuncName", m_SubFunctionName)
-                    TestDict.Add("IDOfAnyTable", m_RowID)
+                    Dim ParameterDictionary As New cls_DBDictionary(8)
+                    ParameterDictionary.Add("FrameName", m_FrameName)
+                    ParameterDictionary.Add("SubFuncName", m_SubFunctionName)
+                    ParameterDictionary.Add("IDOfAnyTable", m_RowID)
                     ' These reads need four tokens after "W". With fewer, the index error is
                     ' caught and 0 is returned.
-                    TestDict.Add("TableName", [ParamArray](TestValue + 2))
-                    TestDict.Add("ColName", [ParamArray](TestValue + 3))
-                    TestDict.Add("TypeName", [ParamArray](TestValue + 4))
-                    TestDict.Add("IsFinal", m_IsFinal)
+                    ParameterDictionary.Add("TableName", ArrayTag(INDEXW + 2))
+                    ParameterDictionary.Add("ColName", ArrayTag(INDEXW + 3))
+                    ParameterDictionary.Add("TypeName", ArrayTag(INDEXW + 4))
+                    ParameterDictionary.Add("IsFinal", m_IsFinal)
 
-                    Select Case [ParamArray](TestValue + 1)
+                    Select Case ArrayTag(INDEXW + 1)
 
                         Case "RB"
-                            If WDscr > -1 Then
+                            If INDEXV > -1 Then
                                 ' An unchecked radio button returns without saving, so only the
                                 ' checked button of a group writes its value.
                                 If CType(m_Control, RadioButton).Checked Then
-                                    TestDict.Add("Value", [ParamArray](WDscr + 1))
+                                    ParameterDictionary.Add("Value", ArrayTag(INDEXV + 1))
                                 Else
                                     Return 0
                                 End If
                             End If
 
                         Case "TX"
-                            TestDict.Add("Value", CType(m_Control, TextBox).Text)
+                            ParameterDictionary.Add("Value", CType(m_Control, TextBox).Text)
 
                         Case "CHECK"
-                            TestDict.Add("Value", CType(m_Control, CheckBox).Checked)
+                            ParameterDictionary.Add("Value", CType(m_Control, CheckBox).Checked)
 
                         Case "DTP"
                             If CType(m_Control, DateTimePicker).Checked = False Then
                                 ' An unchecked date picker stores DBNull instead of its displayed
                                 ' date.
-                                TestDict.Add("Value", DBNull.Value)
+                                ParameterDictionary.Add("Value", DBNull.Value)
                             Else
                                 ' The date is sent as text in the current culture's default
                                 ' format.
-                                TestDict.Add("Value", CType(m_Control, DateTimePicker).Value.ToString)
+                                ParameterDictionary.Add("Value", CType(m_Control, DateTimePicker).Value.ToString)
                             End If
 
                         Case "CB"
-                            TestDict.Add("Value", CType(m_Control, ComboBox).SelectedValue)
+                            ParameterDictionary.Add("Value", CType(m_Control, ComboBox).SelectedValue)
                             If CType(m_Control, ComboBox).SelectedValue Is Nothing Then
                                 Return (0)
                             End If
@@ -121,11 +121,11 @@ Public Class cls_FillDBFromControls
 
                     ' Result row layout: column 0 is the status, 1 a message, 2 the value to show,
                     ' and 3 the label colour.
-                    RetDataTable = New cls_DbGetByStoredProc(TestDict, m_StoredProc, m_ConnectionDef).StoredProcRead
+                    RetDataTable = New cls_DbGetByStoredProc(ParameterDictionary, m_StoredProc, m_ConnectionDef).StoredProcRead
                     RowData = RetDataTable.Rows(0).Item(0)
                     TheLabelColor = RetDataTable.Rows(0).Item(3)
                     ' FEHLERFARBE SETZEN
-                    SetLabelColor(m_Control, [ParamArray], TheLabelColor)
+                    SetLabelColor(m_Control, ArrayTag, TheLabelColor)
 
                     Select Case RowData
 
@@ -135,7 +135,7 @@ Public Class cls_FillDBFromControls
                             ' so the screen shows what was stored.
                             If Not RetDataTable.Rows(0).Item(2) Is DBNull.Value Then
 
-                                Select Case [ParamArray](TestValue + 1)
+                                Select Case ArrayTag(INDEXW + 1)
 
                                     Case "RB"
                                         CType(m_Control, RadioButton).Checked = RetDataTable.Rows(0).Item(2)
@@ -206,16 +206,16 @@ Public Class cls_FillDBFromControls
     Private Function FindControl(TheControl As Control, TheString() As String) As Control
 
         Dim TestControl As Control
-        Dim TestValue As Integer
+        Dim INDEXL As Integer
 
         TestControl = Nothing
-        TestValue = GetIndexOf("L", TheString)
+        INDEXL = GetIndexOf("L", TheString)
 
-        If TestValue > -1 Then
+        If INDEXL > -1 Then
             ' Only direct siblings in the same parent are searched. The control must have a
             ' parent.
             For Each TestControl In TheControl.Parent.Controls()
-                If TestControl.Name = TheString(TestValue + 1) Then
+                If TestControl.Name = TheString(INDEXL + 1) Then
                     Return TestControl
                 End If
             Next
@@ -246,37 +246,37 @@ Public Class cls_FillDBFromControls
 
     Public Function DB_Fill() As Integer
 
-        Dim [ParamArray]() As String
-        Dim TestValue, WDscr, WValue As Integer
+        Dim ArrayTag() As String
+        Dim INDEXD, INDEXW, INDEXV As Integer
         Dim DbResultTable As DataTable
         Dim ParameterDictionary As cls_DBDictionary
 
         ' Wert holen und Datenbankfeldbezeichnung ermitteln
-        [ParamArray] = m_ControlTag.Split(";")
-        TestValue = GetIndexOf("D", [ParamArray])
-        WDscr = GetIndexOf("W", [ParamArray])
-        WValue = GetIndexOf("V", [ParamArray])
+        ArrayTag = m_ControlTag.Split(";")
+        INDEXD = GetIndexOf("D", ArrayTag)
+        INDEXW = GetIndexOf("W", ArrayTag)
+        INDEXV = GetIndexOf("V", ArrayTag)
 
         ' Wert aus feld lesen und in geeignetes Transferfeld schreiben
-        If WDscr > -1 And WValue > -1 Then
+        If INDEXW > -1 And INDEXV > -1 Then
 
             ' The procedure name is built from the table token, e.g. "W;RB;KA50;…" gives
             ' "SP_KA50_SAVE14".
-            m_StoredProc = "SP_" & [ParamArray](WDscr + 2) & "_SAVE14"
+            m_StoredProc = "SP_" & ArrayTag(INDEXW + 2) & "_SAVE14"
 
             ParameterDictionary = New cls_DBDictionary(10)
             ParameterDictionary.Add("ID", m_RowID)
-            ParameterDictionary.Add("ColName", [ParamArray](WDscr + 3))
-            ParameterDictionary.Add("TypeName", [ParamArray](WDscr + 4))
+            ParameterDictionary.Add("ColName", ArrayTag(INDEXW + 3))
+            ParameterDictionary.Add("TypeName", ArrayTag(INDEXW + 4))
 
-            Select Case [ParamArray](WDscr + 1)
+            Select Case ArrayTag(INDEXW + 1)
 
                 Case "RB"
                     If CType(m_Control, RadioButton).Checked Then
-                        If TestValue > -1 Then
+                        If INDEXD > -1 Then
 
-                            If [ParamArray](TestValue + 1) = "0" Then
-                                ParameterDictionary.Add("Value", [ParamArray](WValue + 1))
+                            If ArrayTag(INDEXD + 1) = "0" Then
+                                ParameterDictionary.Add("Value", ArrayTag(INDEXV + 1))
                                 ' Prepending "D;1;" marks the radio button as saved. A later
                                 ' instance then finds "D" followed by "1" and skips saving. This
                                 ' instance still holds the old Tag.
@@ -287,7 +287,7 @@ Public Class cls_FillDBFromControls
 
                         Else
 
-                            ParameterDictionary.Add("Value", [ParamArray](WValue + 1))
+                            ParameterDictionary.Add("Value", ArrayTag(INDEXV + 1))
                             m_Control.Tag = "D;1;" + m_Control.Tag
 
                         End If
