@@ -29,9 +29,8 @@ Public Class cls_DbGetByStoredProc
 
     Public Sub New(ByVal TheStoredProcName As String, ByVal TheConnectionDef As Integer)
         ' A single reference is wrapped in a one-element array so all paths share the array form.
-        Dim xArray() As Integer = {TheConnectionDef}
         m_StoredProc = TheStoredProcName
-        m_ConnectionDef = xArray
+        m_ConnectionDef = {TheConnectionDef}
     End Sub
 
 
@@ -42,10 +41,9 @@ Public Class cls_DbGetByStoredProc
     End Sub
 
     Public Sub New(ByVal TheDictionary As cls_DBDictionary, TheStoredProcName As String, ByVal TheConnectionDef As Integer)
-        Dim xArray() As Integer = {TheConnectionDef}
         m_Dictionary = TheDictionary
         m_StoredProc = TheStoredProcName
-        m_ConnectionDef = xArray
+        m_ConnectionDef = {TheConnectionDef}
     End Sub
 
 
@@ -57,9 +55,8 @@ Public Class cls_DbGetByStoredProc
     End Sub
 
     Public Sub New(ByVal TheRowID As Integer, ByVal TheStoredProcName As String, ByVal TheConnectionDef As Integer)
-        Dim xArray() As Integer = {TheConnectionDef}
         m_StoredProc = TheStoredProcName
-        m_ConnectionDef = xArray
+        m_ConnectionDef = {TheConnectionDef}
 
         m_RowID = TheRowID
     End Sub

@@ -57,29 +57,20 @@ Public Class cls_FilesFromDB
     ''' every lookup passes an array to cls_DbGetByStoredProc.
     ''' </summary>
     Public Sub New(TheIDKunde As Integer, TheConnectionDef As Integer, TheApplicationDataPath As String)
-        Dim MyConnectionDef(0) As Integer
-
-        MyConnectionDef(0) = TheConnectionDef
         m_CurrentIDKunde = TheIDKunde
-        m_ConnectionDef = MyConnectionDef
+        m_ConnectionDef = {TheConnectionDef}
         m_ApplicationDataPath = TheApplicationDataPath
     End Sub
     Public Sub New(TheIDKunde As Integer, TheConnectionDef As Integer, TheApplicationDataPath As String, TheCurrentIDAuftrag As Integer, TheTyp As Integer)
-        Dim MyConnectionDef(0) As Integer
-
-        MyConnectionDef(0) = TheConnectionDef
         m_CurrentIDKunde = TheIDKunde
-        m_ConnectionDef = MyConnectionDef
+        m_ConnectionDef = {TheConnectionDef}
         m_ApplicationDataPath = TheApplicationDataPath
         m_Type = TheTyp
         m_CurrentIDAuftrag = TheCurrentIDAuftrag
     End Sub
     Public Sub New(TheIDKunde As Integer, TheConnectionDef As Integer, TheApplicationDataPath As String, TheTextID As Integer)
-        Dim MyConnectionDef(0) As Integer
-
-        MyConnectionDef(0) = TheConnectionDef
         m_CurrentIDKunde = TheIDKunde
-        m_ConnectionDef = MyConnectionDef
+        m_ConnectionDef = {TheConnectionDef}
         m_ApplicationDataPath = TheApplicationDataPath
         m_IDText = TheTextID
     End Sub

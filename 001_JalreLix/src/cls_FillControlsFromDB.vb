@@ -26,12 +26,10 @@ Public Class cls_FillControlsFromDB
     Public Sub New(ByVal TheID As Integer, ByVal TheStoredProc As String, ByVal TheIDKeyWordStoredProc As String, ByVal TheConnectionDef As Integer)
         ' Wraps the single connection value in a one-element array, so both constructors leave
         ' m_ConnectionDef in the same form.
-        Dim APom(0) As Integer
-        APom(0) = TheConnectionDef
         m_RowID = TheID
         m_StoredProc = TheStoredProc
         m_IDKeyWordStoredProc = TheIDKeyWordStoredProc
-        m_ConnectionDef = APom
+        m_ConnectionDef = {TheConnectionDef}
     End Sub
     ''' <summary>
     ''' Leaves the procedure, keyword and row ID unset. This suits only the overloads that receive a

@@ -33,13 +33,10 @@ Public Class cls_FillDBFromControls
 
     Sub New(TheControl As Control, TheRowID As Integer, TheConnectionDef As Integer, TheFrameName As String,
             TheSubFunctionName As String, TheIsFinal As Integer)
-        Dim IntArray(0) As Integer
-        IntArray(0) = TheConnectionDef
-
         m_Control = TheControl
         m_ControlTag = m_Control.Tag
         m_RowID = TheRowID
-        m_ConnectionDef = IntArray
+        m_ConnectionDef = {TheConnectionDef}
         m_SubFunctionName = TheSubFunctionName
         m_FrameName = TheFrameName
         m_IsFinal = TheIsFinal

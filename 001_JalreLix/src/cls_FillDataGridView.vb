@@ -34,10 +34,8 @@ Public Class cls_FillDataGridView
     Public Sub New(ByVal TheDictionary As cls_DBDictionary, ByVal TheStoredProc As String,
                    ByVal TheConnectionDef As Integer, ByVal TheDataGridView As DataGridView)
 
-        Dim IntArray(0) As Integer
-        IntArray(0) = TheConnectionDef
         m_cls_DBDictionary = TheDictionary
-        m_ConnectionDef = IntArray
+        m_ConnectionDef = {TheConnectionDef}
         m_StoredProc = TheStoredProc
         m_DataGridView = TheDataGridView
     End Sub
