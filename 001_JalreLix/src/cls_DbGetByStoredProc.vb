@@ -132,9 +132,7 @@ Public Class cls_DbGetByStoredProc
     ''' runs.
     ''' </summary>
     Public Function StoredProcRead_Prepare(ByRef TheDictionary As cls_DBDictionary, ByVal TheStoredProcName As String, ByVal TheConnectionDef() As Integer, TheConnection As SqlClient.SqlConnection) As SqlClient.SqlDataAdapter
-        Dim xSQLConnection As SqlClient.SqlConnection = Nothing
         Try
-            Dim xNewTable As New DataTable                   'generate the temp data table to recieve the data
             Dim xSqlCommand As New System.Data.SqlClient.SqlCommand
             xSqlCommand.CommandText = TheStoredProcName
             xSqlCommand.Connection = TheConnection
@@ -203,7 +201,6 @@ Public Class cls_DbGetByStoredProc
     ''' </summary>
     Public Function InsertUpdateText(ByVal TheText As String, ByVal TheConnectionDef As Integer) As DataTable
         Dim xSQLConnection As SqlClient.SqlConnection = Nothing
-        Dim MyConnection As New cls_Connection
         Dim xCountAttempts As Integer
         While True
             xCountAttempts += 1

@@ -126,8 +126,6 @@ Public Class cls_FillControlsFromDB
         ' --------------------------------------------------------------------
         Dim ArrayTag() As String
         Dim INDEXR As Integer = 0
-        Dim INDEXL As Integer = 0
-        Dim INDEXW As Integer = 0
         Try
             If TheControl.Tag IsNot Nothing And Not TheControl.Tag = "" Then
                 ArrayTag = TheControl.Tag.Split(";")
@@ -288,8 +286,6 @@ Public Class cls_FillControlsFromDB
         Dim FR As ToolStripItem = Nothing
         Dim ArrayTag() As String
         Dim INDEXR As Integer = 0
-        Dim INDEXL As Integer = 0
-        Dim INDEXW As Integer = 0
 
         ' Only top-level items are visited; items inside drop-downs are not filled. An error is
         ' reported per item, and the items after it are still filled.
