@@ -155,14 +155,14 @@ Public Class cls_FilesFromDB
         MyFileName = MyStrArr(UBound(MyStrArr))
 
         MyDictionary = New cls_DBDictionary(2)
-        MyDictionary.Add("IDKunde", m_CurrentIDKunde)
+        MyDictionary.Add(c_SPPKW_GET_IDByName14_IdKunde, m_CurrentIDKunde)
         MyDictionary.Add(c_SPPKW_GET_IDByName14_NameDatei, MyFileName)
         Try
             MyDataTable = New cls_DbGetByStoredProc(MyDictionary, c_SPN_GET_IDByName14, m_ConnectionDef).StoredProcLoad()
 
             ' Only the first row is read. An empty result or any database error ends in the
             ' Catch, so "not found" and "failed" both give 0.
-            Get_ID_ByNameFromDateien = CInt(MyDataTable.Rows(0)("ID")) ' Dateiname ist eindeutig. Das heisst, es gibt nur eine Zeile die MyDataTable. 
+            Get_ID_ByNameFromDateien = CInt(MyDataTable.Rows(0)(c_SPRC_GET_IDByName14_RowID)) ' Dateiname ist eindeutig. Das heisst, es gibt nur eine Zeile die MyDataTable. 
             'Das ist bei der Notiz rowID ("ID") hier.
         Catch ex As Exception
             ' Callers treat 0 as "no file" through their MyID > 0 checks.
@@ -174,14 +174,14 @@ Public Class cls_FilesFromDB
         Dim MyDataTable As DataTable
 
         MyDictionary = New cls_DBDictionary(3)
-        MyDictionary.Add("IDKunde", m_CurrentIDKunde)
+        MyDictionary.Add(c_SPPKW_GET_IDByKundeAuftragType14_IDKunde, m_CurrentIDKunde)
         MyDictionary.Add(c_SPPKW_GET_IDByKundeAuftragType14_IDAuftrag, m_CurrentIDAuftrag)
         MyDictionary.Add(c_SPPKW_GET_IDByKundeAuftragType14_IDType, m_Type)
         Try
             MyDataTable = New cls_DbGetByStoredProc(MyDictionary, c_SPN_GET_IDByKundeAuftragType14, m_ConnectionDef).StoredProcLoad()
 
             ' As in the name lookup, no row and any error both lead to 0.
-            Get_ID_ByKundeAuftragTypFromDateien = CInt(MyDataTable.Rows(0)("ID")) ' KundeAuftragType ist eindeutig. Das heisst, es gibt nur eine Zeile die MyDataTable. 
+            Get_ID_ByKundeAuftragTypFromDateien = CInt(MyDataTable.Rows(0)(c_SPRC_GET_IDByKundeAuftragType14_RowID)) ' KundeAuftragType ist eindeutig. Das heisst, es gibt nur eine Zeile die MyDataTable. 
             'Das ist bei der Notiz rowID ("ID") hier.
         Catch ex As Exception
             Get_ID_ByKundeAuftragTypFromDateien = 0
@@ -212,7 +212,7 @@ Public Class cls_FilesFromDB
         Dim MyKey As String = ""
 
         If TheRowID = 0 Then
-            Return "" & ""
+            Return ""
         End If
         ' Without decryption and decompression, the blob goes straight to the destination and
         ' replaces any existing file.
