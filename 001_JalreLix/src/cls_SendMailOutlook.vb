@@ -22,7 +22,6 @@ Public Class cls_SendMailOutlook
             Mail.Recipients.Add(TheEmpfaenger).type = 1
             Mail.Subject = TheBetreff
             Mail.Body = TheBodytext
-            Mail.Body = TheBodytext
             If TheAnhang <> "" Then
                 Mail.Attachments.add(TheAnhang)
             End If
