@@ -17,8 +17,8 @@ Public Class cls_EMU_WebConnection
 
     Public Shared Sub KillSftpClient()
         Try
-            If cls_SFPTShared.SFTP_Client IsNot Nothing Then
-                cls_SFPTShared.SFTP_Client.Disconnect()
+            If cls_SFTPShared.SFTP_Client IsNot Nothing Then
+                cls_SFTPShared.SFTP_Client.Disconnect()
             End If
         Catch ex As Exception
 
@@ -244,16 +244,16 @@ Public Class cls_EMU_WebConnection
             Dim m_DestFile() As String = m_DestPath.Split(New String() {".example/"}, StringSplitOptions.None)
 
             '-- neu mit Login aufmachen mit NEUEM SFTP STANDART.
-            If cls_SFPTShared.SFTP_Client Is Nothing OrElse cls_SFPTShared.SFTP_Client.IsConnected = False Then
-                cls_SFPTShared.SFTP_Client = New Renci.SshNet.SftpClient("ftp.vendor.example", TheUser, ThePW)
-                AddHandler cls_SFPTShared.SFTP_Client.HostKeyReceived, AddressOf cls_SFPTShared.CheckHostKey
-                Call cls_SFPTShared.SFTP_Client.Connect()
+            If cls_SFTPShared.SFTP_Client Is Nothing OrElse cls_SFTPShared.SFTP_Client.IsConnected = False Then
+                cls_SFTPShared.SFTP_Client = New Renci.SshNet.SftpClient("ftp.vendor.example", TheUser, ThePW)
+                AddHandler cls_SFTPShared.SFTP_Client.HostKeyReceived, AddressOf cls_SFTPShared.CheckHostKey
+                Call cls_SFTPShared.SFTP_Client.Connect()
             End If
             '-- die Memory Stream
             Dim msSource As New IO.MemoryStream(System.IO.File.ReadAllBytes(TheSourceOfflinePathName))
             Try
                 '-- Memory Stream auf Web übertragen.
-                cls_SFPTShared.SFTP_Client.UploadFile(msSource, "/" & m_DestFile(1), True, Nothing)
+                cls_SFTPShared.SFTP_Client.UploadFile(msSource, "/" & m_DestFile(1), True, Nothing)
             Catch ex As Exception
                 Throw
             End Try
@@ -302,16 +302,16 @@ Public Class cls_EMU_WebConnection
             Dim m_DestFile() As String = m_DestPath.Split(New String() {".example/"}, StringSplitOptions.None)
 
             '-- neu mit Login aufmachen.
-            If cls_SFPTShared.SFTP_Client Is Nothing OrElse cls_SFPTShared.SFTP_Client.IsConnected = False Then
-                cls_SFPTShared.SFTP_Client = New Renci.SshNet.SftpClient("ftp.vendor.example", TheUser, ThePW)
-                AddHandler cls_SFPTShared.SFTP_Client.HostKeyReceived, AddressOf cls_SFPTShared.CheckHostKey
-                Call cls_SFPTShared.SFTP_Client.Connect()
+            If cls_SFTPShared.SFTP_Client Is Nothing OrElse cls_SFTPShared.SFTP_Client.IsConnected = False Then
+                cls_SFTPShared.SFTP_Client = New Renci.SshNet.SftpClient("ftp.vendor.example", TheUser, ThePW)
+                AddHandler cls_SFTPShared.SFTP_Client.HostKeyReceived, AddressOf cls_SFTPShared.CheckHostKey
+                Call cls_SFTPShared.SFTP_Client.Connect()
             End If
             Try
                 '-- die Memory Stream
                 Dim msSource As New IO.MemoryStream(SourceBytes)
                 '-- Memory Stream auf Web übertragen.
-                cls_SFPTShared.SFTP_Client.UploadFile(msSource, "/" & m_DestFile(1), True, Nothing)
+                cls_SFTPShared.SFTP_Client.UploadFile(msSource, "/" & m_DestFile(1), True, Nothing)
             Catch ex As Exception
                 Throw
             End Try
@@ -585,17 +585,17 @@ Public Class cls_EMU_WebConnection
 
             Dim m_IO As New MemoryStream
             '-- neu mit Login aufmachen.
-            If cls_SFPTShared.SFTP_Client Is Nothing OrElse cls_SFPTShared.SFTP_Client.IsConnected = False Then
-                cls_SFPTShared.SFTP_Client = New Renci.SshNet.SftpClient("ftp.vendor.example", TheUser, ThePW)
-                AddHandler cls_SFPTShared.SFTP_Client.HostKeyReceived, AddressOf cls_SFPTShared.CheckHostKey
-                Call cls_SFPTShared.SFTP_Client.Connect()
+            If cls_SFTPShared.SFTP_Client Is Nothing OrElse cls_SFTPShared.SFTP_Client.IsConnected = False Then
+                cls_SFTPShared.SFTP_Client = New Renci.SshNet.SftpClient("ftp.vendor.example", TheUser, ThePW)
+                AddHandler cls_SFTPShared.SFTP_Client.HostKeyReceived, AddressOf cls_SFTPShared.CheckHostKey
+                Call cls_SFTPShared.SFTP_Client.Connect()
             End If
 
             Try
                 If url.ToLower.StartsWith("ftp://www.") Then
-                    cls_SFPTShared.SFTP_Client.DownloadFile(url.Replace("ftp://www.vendor.example", ""), m_IO, Nothing)
+                    cls_SFTPShared.SFTP_Client.DownloadFile(url.Replace("ftp://www.vendor.example", ""), m_IO, Nothing)
                 Else
-                    cls_SFPTShared.SFTP_Client.DownloadFile(url.Replace("http://update.vendor.example", ""), m_IO, Nothing)
+                    cls_SFTPShared.SFTP_Client.DownloadFile(url.Replace("http://update.vendor.example", ""), m_IO, Nothing)
                 End If
             Catch ex As Exception
             End Try

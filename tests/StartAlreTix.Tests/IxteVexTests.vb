@@ -64,13 +64,13 @@ Public Class IxteVexTests
         File.WriteAllText(TheFile, "a")
         Dim TheWeb As New cls_EMU_WebConnection(False)
         TheWeb.Save_ClientFile_CompCrypt_ToWeb(TheFile, "ftp://www.vendor.example/RelatingClients/999999/a.compcrypt")
-        Assert.True(cls_SFPTShared.SFTP_Client.IsConnected)
+        Assert.True(cls_SFTPShared.SFTP_Client.IsConnected)
         Assert.NotEqual("", GetSetting("JUMASXP", "AlreTixUpdate", "SftpHostKey"))
 
         cls_EMU_WebConnection.KillSftpClient()
         SaveSetting("JUMASXP", "AlreTixUpdate", "SftpHostKey", Convert.ToBase64String({1, 2, 3}))
         Assert.ThrowsAny(Of Exception)(Sub() TheWeb.Save_ClientFile_CompCrypt_ToWeb(TheFile, "ftp://www.vendor.example/RelatingClients/fehlt/a.compcrypt"))
-        Assert.False(cls_SFPTShared.SFTP_Client.IsConnected)
+        Assert.False(cls_SFTPShared.SFTP_Client.IsConnected)
         cls_EMU_WebConnection.KillSftpClient()
     End Sub
 
