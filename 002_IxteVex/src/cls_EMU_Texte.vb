@@ -69,7 +69,7 @@ Public Class cls_EMU_Texte
     Public Function Get_NegativListe() As String()
         Try
             Dim MyNetConnection As New cls_EMU_NetConnection
-            Return (MyNetConnection.Get_NegativListe("\\192.168.1.10\Develop\Develop_AlreTix\Update\Current\StdTexte\NegativListe\AllTexteNegativListe.txt"))
+            Return (MyNetConnection.Get_NegativListe(Me.P_CPOF_AllTexte_NegativListe_FPN))
         Catch ex As Exception
             Throw
         End Try

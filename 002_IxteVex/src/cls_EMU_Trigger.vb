@@ -30,7 +30,7 @@ Public Class cls_EMU_Trigger
     Public Function Get_NegativListe() As String()
         Try
             Dim MyNetConnection As New cls_EMU_NetConnection
-            Return (MyNetConnection.Get_NegativListe("\\192.168.1.10\Develop\Develop_AlreTix\Update\Current\Trigger\NegativListe\AllTriggerNegativListe.txt"))
+            Return (MyNetConnection.Get_NegativListe(Me.P_CPOF_AllTrigger_NegativListe_FPN))
         Catch ex As Exception
             Throw
         End Try
