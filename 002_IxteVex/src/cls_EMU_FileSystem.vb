@@ -20,7 +20,7 @@ Public Class cls_EMU_FileSystem
     ''' </summary>
     Public Sub CreateDirsToFile(ByVal TheFileName As String)
         Try
-            Dim myDirInfo As DirectoryInfo = Directory.CreateDirectory(Path.GetDirectoryName(TheFileName))
+            Directory.CreateDirectory(Path.GetDirectoryName(TheFileName))
         Catch ex As Exception
             Throw
         End Try
@@ -85,7 +85,7 @@ Public Class cls_EMU_FileSystem
 
             Dim myStringBuilder As New StringBuilder
 
-            ' If TheUNC_Path_or_Name begins with "\\" then
+            ' If TheFilePathName begins with "\\" then
             '	it already is a UNC path and our job is done.
             '	This check speeds up the operation in case we run on the server itself.
 
@@ -105,9 +105,9 @@ Public Class cls_EMU_FileSystem
                 End If
             Next
 
-            ' If TheUNC_Path_or_Name is a network drive (driveType = 4) then
+            ' If TheFilePathName is on a network drive then
             'Return the UNC path of the drive.
-            If myDriveType = 4 Then
+            If myDriveType = DriveType.Network Then
                 UNC_Path_sLen = UNC_Path_s.Length
                 ' Only "X:" is passed. The buffer holds 130 characters; if the remote name is
                 ' longer, the call fails and the input comes back unchanged.
