@@ -121,10 +121,9 @@ Public Class cls_EMU_System
     Default Public ReadOnly Property SollUpdateErfolgen(ByVal TheLastUpdateInService As String, ByVal TheLaufSystem As Integer) As Boolean
         Get
             Dim TheNetConnection As New cls_EMU_NetConnection
-            Dim TheFileSystem As New cls_EMU_System
             Try
                 Dim TheSection = P_CAOF_LastInfoUpdate_Ini_SectionName_System(TheLaufSystem)
-                Dim TheLastPositivUpdate As String = TheFileSystem.ReadPrivateProfileString(TheSection, "LastPositivUpdate", TheNetConnection.P_VCOF_Net_Update_IniFile_FPN)
+                Dim TheLastPositivUpdate As String = ReadPrivateProfileString(TheSection, "LastPositivUpdate", TheNetConnection.P_VCOF_Net_Update_IniFile_FPN)
                 ' A missing, empty or unparsable LastPositivUpdate counts as "never updated" and
                 ' forces an update. The template seeds 1.1.2000, so a fresh file also asks for an
                 ' update. IsDate and CDate parse with the current culture.
@@ -304,11 +303,10 @@ Public Class cls_EMU_System
     Public ReadOnly Property GetUpdateMacAdress As String
         Get
             Dim TheNetConnection As New cls_EMU_NetConnection
-            Dim TheFileSystem As New cls_EMU_System
             Try
                 ' Returns the MAC stored by WriteAllGlobalSystemInfos, or "" if it has not been
                 ' written yet. This is not the MAC read live by GetLocalMacAddress.
-                Return TheFileSystem.ReadPrivateProfileString("Global", "MAC", TheNetConnection.P_VCOF_Net_Update_IniFile_FPN)
+                Return ReadPrivateProfileString("Global", "MAC", TheNetConnection.P_VCOF_Net_Update_IniFile_FPN)
             Catch ex As Exception
                 Throw
             End Try
@@ -317,9 +315,7 @@ Public Class cls_EMU_System
     End Property
 
     Public Sub WriteAllGlobalSystemInfos()
-        Dim TheWebConnection As New cls_EMU_WebConnection(True)
         Dim TheNetConnection As New cls_EMU_NetConnection
-        Dim TheFileSystem As New cls_EMU_System
         Dim TheSection = P_CAOF_LastInfoUpdate_Ini_SectionName_Global
         ' Only a new file gets the template first; an existing one keeps its sections and dates.
         If Not IO.File.Exists(TheNetConnection.P_VCOF_Net_Update_IniFile_FPN) Then
@@ -332,7 +328,6 @@ Public Class cls_EMU_System
             Dim TheAlreTixUpdateAssemblyVersion As String = GetSetting(P_CCOF_JUMASXP, P_CCOF_AlreTixUpdate, P_CCOF_GlobalUpdateVersion, "")
             Dim TheAlreTixUpdateStartProgrammName As String = GetSetting(P_CCOF_JUMASXP, P_CCOF_AlreTixUpdate, P_CCOF_StartGlobalUpdatePathName, "")
             Dim TheAlreTixUpdateStartAssemblyVersion As String = GetSetting(P_CCOF_JUMASXP, P_CCOF_AlreTixUpdate, P_CCOF_StartGlobalUpdateVersion, "")
-            Dim TheUpdateTyp As Integer
 
             ' Writing "0" first means the key always ends up as 0 or 1. An unset or non-numeric
             ' hour gives Val = 0 and stays 0. Only an hour above 6 gives 1. SaveTyp below follows
@@ -486,7 +481,6 @@ Public Class cls_EMU_System
     ''' </summary>
     Public Sub WriteAllSystemInfos(ByVal TheLaufSystem As Integer, ByVal TheLastPositivUpdate As String, ByVal TheLastPositivSicherungNacht As String, ByVal TheLastPositivSicherungMittag As String, Optional ByVal TheLastUpdateFehler As String = "")
         Dim TheNetConnection As New cls_EMU_NetConnection
-        Dim TheWebConnection As New cls_EMU_WebConnection(True)
         Try
 
             Dim TheSection = P_CAOF_LastInfoUpdate_Ini_SectionName_System(TheLaufSystem)
@@ -515,7 +509,6 @@ Public Class cls_EMU_System
     End Sub
     Public Sub WriteAllSystemInfosTry(ByVal TheLaufSystem As Integer, ByVal TheLastTryUpdate As String, ByVal TheLastTrySicherungNacht As String, ByVal TheLastTrySicherungMittag As String)
         Dim TheNetConnection As New cls_EMU_NetConnection
-        Dim TheWebConnection As New cls_EMU_WebConnection(True)
         Try
 
             Dim TheSection = P_CAOF_LastInfoUpdate_Ini_SectionName_System(TheLaufSystem)
@@ -569,7 +562,6 @@ Public Class cls_EMU_System
     Public Sub WritePCInfosIsTerminalServer(ByVal TheIniFile_FPN As String)
         Try
             WritePCInfos(TheIniFile_FPN)
-            Dim TheNetConnection As New cls_EMU_NetConnection
             ' WritePCInfos first stores "N". This write must come after it to leave "J" in the
             ' file.
             WritePrivateProfileString("Arbeitsplatz" & GetLocalMacAddress, "IstTerminalServerGekoppelt", "J", TheIniFile_FPN)
@@ -579,7 +571,6 @@ Public Class cls_EMU_System
     End Sub
     Public Sub WritePCInfos(ByVal TheIniFile_FPN As String)
         Try
-            Dim TheNetConnection As New cls_EMU_NetConnection
             ' The workstation section is keyed by the MAC address, for example
             ' "Arbeitsplatz001122334455". If no MAC is found, every such machine shares the plain
             ' "Arbeitsplatz" section.
@@ -602,7 +593,6 @@ Public Class cls_EMU_System
     End Sub
     Public Sub WritePCInfos_PositvUpdate(ByVal TheIniFile_FPN As String)
         Try
-            Dim TheNetConnection As New cls_EMU_NetConnection
             ' The timestamp is written with Now.ToString, so its format follows the current
             ' culture, like the dates parsed in SollUpdateErfolgen.
             WritePrivateProfileString("Arbeitsplatz" & GetLocalMacAddress, "LastPositivUpdate", Now.ToString, TheIniFile_FPN)
@@ -613,7 +603,6 @@ Public Class cls_EMU_System
     End Sub
     Public Sub WritePCInfos_LastTryUpdate(ByVal TheIniFile_FPN As String)
         Try
-            Dim TheNetConnection As New cls_EMU_NetConnection
             WritePrivateProfileString("Arbeitsplatz" & GetLocalMacAddress, "LastTryUpdate", Now.ToString, TheIniFile_FPN)
         Catch ex As Exception
             Throw
