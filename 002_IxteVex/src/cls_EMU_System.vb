@@ -149,11 +149,11 @@ Public Class cls_EMU_System
         Get
             Try
                 Dim TheIDDictonary As New cls_DBDictionary("ID")
-                Dim TheReadStandardTextPrepareVorlageStoredProc As New cls_DbGetByStoredProc(TheIDDictonary, "SP_KA11_P1_Kanzlei_LD", TheConnectionNumber)
-                Dim TheStandardTextPrepareVorlageDataTable As DataTable = TheReadStandardTextPrepareVorlageStoredProc.StoredProcRead
+                Dim TheKanzleiStoredProc As New cls_DbGetByStoredProc(TheIDDictonary, "SP_KA11_P1_Kanzlei_LD", TheConnectionNumber)
+                Dim TheKanzleiDataTable As DataTable = TheKanzleiStoredProc.StoredProcRead
                 ' Only the first row is read. No row, a database error or a missing column all end
                 ' in the catch.
-                Return TheStandardTextPrepareVorlageDataTable.Rows(0).Item("Kundennummer").ToString
+                Return TheKanzleiDataTable.Rows(0).Item("Kundennummer").ToString
             Catch ex As Exception
                 ' "999999" is returned instead of an exception, so callers always get a string.
                 ' Uploads without a readable customer number end up in that folder.
