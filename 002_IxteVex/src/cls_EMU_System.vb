@@ -258,7 +258,7 @@ Public Class cls_EMU_System
     Public Function ReadPrivateProfileString(ByVal TheSection As String, ByVal TheKey As String, ByVal TheIniFile_FPN As String) As String
         ' Values of 2000 characters or more come back cut short, because the API truncates them to
         ' fit the buffer.
-        Dim TheResultBuffer As String = New String(CType(" ", Char), 2000)
+        Dim TheResultBuffer As String = New String(" "c, 2000)
         Dim TheResultValue As Integer
         Dim TheDefaultValue As String
         TheDefaultValue = String.Empty
@@ -290,7 +290,7 @@ Public Class cls_EMU_System
                     Case Else
                         'read it
                         If theInterface.GetPhysicalAddress().ToString <> String.Empty And theInterface.GetPhysicalAddress().ToString <> "00000000000000E0" Then
-                            Return CType(theInterface.GetPhysicalAddress().ToString(), String)
+                            Return theInterface.GetPhysicalAddress().ToString()
                         End If
                 End Select
             Next
@@ -575,7 +575,6 @@ Public Class cls_EMU_System
             ' "Arbeitsplatz001122334455". If no MAC is found, every such machine shares the plain
             ' "Arbeitsplatz" section.
             Dim TheSection As String = "Arbeitsplatz" & GetLocalMacAddress()
-            WritePrivateProfileString(TheSection, "USER", Environment.UserName, TheIniFile_FPN)
             WritePrivateProfileString(TheSection, "USER", Environment.UserName, TheIniFile_FPN)
             WritePrivateProfileString(TheSection, "PC", Environment.MachineName, TheIniFile_FPN)
             WritePrivateProfileString(TheSection, "IstTerminalServerGekoppelt", "N", TheIniFile_FPN)
