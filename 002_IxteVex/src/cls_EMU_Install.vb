@@ -239,7 +239,6 @@ Public Class cls_EMU_Install
         Try
 
             Dim globalUpdateExe As String = m_EMU_NetConnection.P_VCOF_NET_AppExeAlreTixKundenUpdateAllexe
-            Dim globalUpdateIco As String = globalUpdateExe.Replace(".exe", ".ico")
             Dim flagInstall As Boolean = False
             Dim returnValue As Int32 = 0
 
@@ -292,7 +291,6 @@ Public Class cls_EMU_Install
     Public Function Instal_AlreTixKundenUpdateAll() As Boolean
 
         Dim globalUpdateExe As String = m_EMU_NetConnection.P_VCOF_NET_AppExeAlreTixKundenUpdateAllexe
-        Dim globalUpdateIco As String = globalUpdateExe.Replace(".exe", ".ico")
 
 
         SaveSetting("JUMASXP", "AlreTixUpdate", "C31_Start_Instal_AlreTixKundenUpdateAll", Now.ToString)
@@ -588,14 +586,12 @@ Public Class cls_EMU_Install
             If Directory.Exists(m_EMU_NetConnection.P_VCOF_NET_AppDirStartAlreTixKundenUpdateAll) Then
                 Dim dateiArray() As String = Directory.GetFiles(m_EMU_NetConnection.P_VCOF_NET_AppDirStartAlreTixKundenUpdateAll, "*", SearchOption.AllDirectories)
                 Dim temppath As String
-                Dim thepath As String
                 For Each Datei As String In dateiArray
                     temppath = Datei.Replace(m_EMU_NetConnection.P_VCOF_NET_AppDirStartAlreTixKundenUpdateAll, m_EMU_NetConnection.P_VCOF_NET_AppDirStartAlreTixKundenUpdateAll & "temp")
                     Directory.CreateDirectory(Path.GetDirectoryName(temppath))
                     File.Copy(Datei, temppath)
                 Next
-                thepath = m_EMU_NetConnection.P_VCOF_NET_AppDirStartAlreTixKundenUpdateAll
-                Directory.Delete(thepath, True)
+                Directory.Delete(m_EMU_NetConnection.P_VCOF_NET_AppDirStartAlreTixKundenUpdateAll, True)
                 Directory.CreateDirectory(m_EMU_NetConnection.P_VCOF_NET_AppDirStartAlreTixKundenUpdateAll)
             End If
         Catch ex As Exception
