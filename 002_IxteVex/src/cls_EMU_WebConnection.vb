@@ -190,7 +190,6 @@ Public Class cls_EMU_WebConnection
             '-------------------------------
             m_SourceStream = New MemoryStream
 
-            Dim m_EMU_FileSystem As New cls_EMU_FileSystem
 
             Dim m_Ap_IniSection As String = m_EMU_System.P_CAOF_LastInfoUpdate_Ini_SectionName_Global
             Dim m_TransferPerEmail As String = m_EMU_System.ReadPrivateProfileString(m_Ap_IniSection, "TransferPerEmail", m_EMU_Netconnection.P_VCOF_Net_Update_IniFile_FPN)
@@ -347,15 +346,13 @@ Public Class cls_EMU_WebConnection
             'prüfen ob schon gesendet wurde
             '---------------------------------
             Dim LastValid_Reg_Update_Date As DateTime = CType("1.1.2016", DateTime)
-            Dim EMU_NetCon_KundenUpdate As New cls_EMU_NetConnection
-            Dim EMU_System_KundenUpdate As New cls_EMU_System
 
             Dim m_LastAction_FPN As String = m_EMU_Netconnection.P_VCOF_Net_Update_IniFile_FPN.Replace("AlreTixKundenUpdateAll.ini", "LastActionUpdate.txt")
             Dim m_LastError_FPN As String = m_EMU_Netconnection.P_VCOF_Net_Update_IniFile_FPN.Replace("AlreTixKundenUpdateAll.ini", "LastErrorUpdate.txt")
             '--Wie oft soll versendet werden.
             'Wenn die Abfrage größer gleich 16 wird dann wird versendet
-            Dim m_SaveForEmail As Int32 = Val(EMU_System_KundenUpdate.ReadPrivateProfileString(m_Ap_IniSection, "SaveForEmail", EMU_NetCon_KundenUpdate.P_VCOF_Net_Update_IniFile_FPN))
-            Dim m_LastDate As String = EMU_System_KundenUpdate.ReadPrivateProfileString(m_Ap_IniSection, "DateForEmail", EMU_NetCon_KundenUpdate.P_VCOF_Net_Update_IniFile_FPN)
+            Dim m_SaveForEmail As Int32 = Val(m_EMU_System.ReadPrivateProfileString(m_Ap_IniSection, "SaveForEmail", m_EMU_Netconnection.P_VCOF_Net_Update_IniFile_FPN))
+            Dim m_LastDate As String = m_EMU_System.ReadPrivateProfileString(m_Ap_IniSection, "DateForEmail", m_EMU_Netconnection.P_VCOF_Net_Update_IniFile_FPN)
             If IsDate(m_LastDate) Then
                 LastValid_Reg_Update_Date = CDate(m_LastDate)
             Else
@@ -383,8 +380,8 @@ Public Class cls_EMU_WebConnection
             File.Copy(m_LastError_FPN, m_LastError_FPN & ".txt", True)
 
             'write_SaveForEmail
-            Call WritePrivateProfileString(m_Ap_IniSection, "SaveForEmail", CStr(0), EMU_NetCon_KundenUpdate.P_VCOF_Net_Update_IniFile_FPN)
-            Call WritePrivateProfileString(m_Ap_IniSection, "DateForEmail", CStr(Now), EMU_NetCon_KundenUpdate.P_VCOF_Net_Update_IniFile_FPN)
+            Call WritePrivateProfileString(m_Ap_IniSection, "SaveForEmail", CStr(0), m_EMU_Netconnection.P_VCOF_Net_Update_IniFile_FPN)
+            Call WritePrivateProfileString(m_Ap_IniSection, "DateForEmail", CStr(Now), m_EMU_Netconnection.P_VCOF_Net_Update_IniFile_FPN)
 
 
 
@@ -514,7 +511,6 @@ Public Class cls_EMU_WebConnection
         ''#########################################################
 
         Try
-            Dim m_EMU_FileSystem As New cls_EMU_FileSystem
 
             ' BufferFile (Compcrypt)
             Dim m_TheCompcryptBuffer_FPN As String = TheDestFile_PathName & ".compcrypt"
@@ -652,9 +648,7 @@ Public Class cls_EMU_WebConnection
     Sub ProviderCopyDataFromWeb(TheListbox As Object)
 
         Dim m_EmUpdateService As New cls_EMU_Service
-        Dim EMU_System As New cls_EMU_System
 
-        Dim m_EMU_FileSystem As New cls_EMU_FileSystem
 
 
         Dim m_Results As New StringBuilder("Ergebnisse:")
@@ -847,7 +841,7 @@ Public Class cls_EMU_WebConnection
 
                         Application.DoEvents()
 
-                        Dim m_ZwiErg As String = EMU_System.ReadPrivateProfileString("System" & m_Systems.ToString, "PfadDefinition", m_SoftwareVariante)
+                        Dim m_ZwiErg As String = m_EMU_System.ReadPrivateProfileString("System" & m_Systems.ToString, "PfadDefinition", m_SoftwareVariante)
 
 
                         If m_ZwiErg <> String.Empty Then
@@ -866,7 +860,7 @@ Public Class cls_EMU_WebConnection
                             ObjWs.Cells(m_RowNr, 3) = m_Systems.ToString
                             SetRangeStd(ObjWs.Cells(m_RowNr, 4))
                             'Kunden Id
-                            ObjWs.Cells(m_RowNr, 4) = EMU_System.ReadPrivateProfileString("System" & m_Systems.ToString, "Kundennummer", m_SoftwareVariante)
+                            ObjWs.Cells(m_RowNr, 4) = m_EMU_System.ReadPrivateProfileString("System" & m_Systems.ToString, "Kundennummer", m_SoftwareVariante)
 
                             SetRangeStd(ObjWs.Cells(m_RowNr, 5))
                             If m_ActionResults.Length > 20 Then
@@ -889,14 +883,14 @@ Public Class cls_EMU_WebConnection
 
                             'Art 7
                             SetRangeStd(ObjWs.Cells(m_RowNr, 7))
-                            Dim m_UpdateArt As String = EMU_System.ReadPrivateProfileString("Global", "UpdateTyp", m_SoftwareVariante)
+                            Dim m_UpdateArt As String = m_EMU_System.ReadPrivateProfileString("Global", "UpdateTyp", m_SoftwareVariante)
                             m_UpdateArt = IIf(m_UpdateArt = "", "0", m_UpdateArt)
                             ObjWs.Cells(m_RowNr, 7) = m_UpdateArt
 
                             'Letzer Versuch 8 Import Daten 8
                             SetRangeDate(ObjWs.Cells(m_RowNr, 8))
-                            If IsDate(EMU_System.ReadPrivateProfileString("System" & m_Systems.ToString, "LastTryUpdate", m_SoftwareVariante)) Then
-                                m_LastControlUpdateDatum = CType(EMU_System.ReadPrivateProfileString("System" & m_Systems.ToString, "LastTryUpdate", m_SoftwareVariante), DateTime)
+                            If IsDate(m_EMU_System.ReadPrivateProfileString("System" & m_Systems.ToString, "LastTryUpdate", m_SoftwareVariante)) Then
+                                m_LastControlUpdateDatum = CType(m_EMU_System.ReadPrivateProfileString("System" & m_Systems.ToString, "LastTryUpdate", m_SoftwareVariante), DateTime)
                             Else
                                 m_LastControlUpdateDatum = CType("1.1.2000", DateTime)
                             End If
@@ -931,8 +925,8 @@ Public Class cls_EMU_WebConnection
 
                             'Letzter Erfolg 9 Import Daten 9 
                             SetRangeDate(ObjWs.Cells(m_RowNr, 9))
-                            If IsDate(EMU_System.ReadPrivateProfileString("System" & m_Systems.ToString, "LastPositivUpdate", m_SoftwareVariante)) Then
-                                m_LastControlUpdateDatum = CType(EMU_System.ReadPrivateProfileString("System" & m_Systems.ToString, "LastPositivUpdate", m_SoftwareVariante), DateTime)
+                            If IsDate(m_EMU_System.ReadPrivateProfileString("System" & m_Systems.ToString, "LastPositivUpdate", m_SoftwareVariante)) Then
+                                m_LastControlUpdateDatum = CType(m_EMU_System.ReadPrivateProfileString("System" & m_Systems.ToString, "LastPositivUpdate", m_SoftwareVariante), DateTime)
                             Else
                                 m_LastControlUpdateDatum = CType("1.1.2000", DateTime)
                             End If
@@ -972,14 +966,14 @@ Public Class cls_EMU_WebConnection
 
                             'Sicherung Art 10
                             SetRangeStd(ObjWs.Cells(m_RowNr, 10))
-                            Dim m_SicherungsArt As String = EMU_System.ReadPrivateProfileString("Global", "SaveTyp", m_SoftwareVariante)
+                            Dim m_SicherungsArt As String = m_EMU_System.ReadPrivateProfileString("Global", "SaveTyp", m_SoftwareVariante)
                             m_SicherungsArt = IIf(m_SicherungsArt = "", "0", m_SicherungsArt)
                             ObjWs.Cells(m_RowNr, 10) = m_SicherungsArt
 
                             'Letzte positive Sicherung Nacht Import Daten 11
                             SetRangeDate(ObjWs.Cells(m_RowNr, 11))
-                            If IsDate(EMU_System.ReadPrivateProfileString("System" & m_Systems.ToString, "LastPositivSicherungNacht", m_SoftwareVariante)) Then
-                                m_LastControlUpdateDatum = CType(EMU_System.ReadPrivateProfileString("System" & m_Systems.ToString, "LastPositivSicherungNacht", m_SoftwareVariante), DateTime)
+                            If IsDate(m_EMU_System.ReadPrivateProfileString("System" & m_Systems.ToString, "LastPositivSicherungNacht", m_SoftwareVariante)) Then
+                                m_LastControlUpdateDatum = CType(m_EMU_System.ReadPrivateProfileString("System" & m_Systems.ToString, "LastPositivSicherungNacht", m_SoftwareVariante), DateTime)
                             Else
                                 m_LastControlUpdateDatum = CType("1.1.2000", DateTime)
                             End If
@@ -1013,8 +1007,8 @@ Public Class cls_EMU_WebConnection
                             'Letzte positive Sicherung Mittag Import Daten 12
                             SetRangeDate(ObjWs.Cells(m_RowNr, 12))
 
-                            If IsDate(EMU_System.ReadPrivateProfileString("System" & m_Systems.ToString, "LastPositivSicherungMittag", m_SoftwareVariante)) Then
-                                m_LastControlUpdateDatum = CType(EMU_System.ReadPrivateProfileString("System" & m_Systems.ToString, "LastPositivSicherungMittag", m_SoftwareVariante), DateTime)
+                            If IsDate(m_EMU_System.ReadPrivateProfileString("System" & m_Systems.ToString, "LastPositivSicherungMittag", m_SoftwareVariante)) Then
+                                m_LastControlUpdateDatum = CType(m_EMU_System.ReadPrivateProfileString("System" & m_Systems.ToString, "LastPositivSicherungMittag", m_SoftwareVariante), DateTime)
                             Else
                                 m_LastControlUpdateDatum = CType("1.1.2000", DateTime)
                             End If
@@ -1085,16 +1079,16 @@ Public Class cls_EMU_WebConnection
                                     End If
 
                                     SetRangeStd(ObjWs.Cells(m_RowNr, m_SpalteNr))
-                                    ObjWs.Cells(m_RowNr, m_SpalteNr) = EMU_System.ReadPrivateProfileString(m_ControlArray(DurchlaufzahlInt32), "PC", m_SoftwareVariante)
+                                    ObjWs.Cells(m_RowNr, m_SpalteNr) = m_EMU_System.ReadPrivateProfileString(m_ControlArray(DurchlaufzahlInt32), "PC", m_SoftwareVariante)
                                     m_SpalteNr = m_SpalteNr + 1
                                     SetRangeStd(ObjWs.Cells(m_RowNr, m_SpalteNr))
 
-                                    ObjWs.Cells(m_RowNr, m_SpalteNr) = EMU_System.ReadPrivateProfileString(m_ControlArray(DurchlaufzahlInt32), "USER", m_SoftwareVariante)
+                                    ObjWs.Cells(m_RowNr, m_SpalteNr) = m_EMU_System.ReadPrivateProfileString(m_ControlArray(DurchlaufzahlInt32), "USER", m_SoftwareVariante)
                                     m_SpalteNr = m_SpalteNr + 1
                                     SetRangeDate(ObjWs.Cells(m_RowNr, m_SpalteNr))
 
-                                    If IsDate(EMU_System.ReadPrivateProfileString(m_ControlArray(DurchlaufzahlInt32), "LastTryUpdate", m_SoftwareVariante)) Then
-                                        m_LastControlUpdateDatum = CType(EMU_System.ReadPrivateProfileString(m_ControlArray(DurchlaufzahlInt32), "LastTryUpdate", m_SoftwareVariante), DateTime)
+                                    If IsDate(m_EMU_System.ReadPrivateProfileString(m_ControlArray(DurchlaufzahlInt32), "LastTryUpdate", m_SoftwareVariante)) Then
+                                        m_LastControlUpdateDatum = CType(m_EMU_System.ReadPrivateProfileString(m_ControlArray(DurchlaufzahlInt32), "LastTryUpdate", m_SoftwareVariante), DateTime)
                                     Else
                                         m_LastControlUpdateDatum = CType("1.1.2000", DateTime)
                                     End If
@@ -1105,8 +1099,8 @@ Public Class cls_EMU_WebConnection
 
                                     SetRangeDate(ObjWs.Cells(m_RowNr, m_SpalteNr))
 
-                                    If IsDate(EMU_System.ReadPrivateProfileString(m_ControlArray(DurchlaufzahlInt32), "LastPositivUpdate", m_SoftwareVariante)) Then
-                                        m_LastControlUpdateDatum = CType(EMU_System.ReadPrivateProfileString(m_ControlArray(DurchlaufzahlInt32), "LastPositivUpdate", m_SoftwareVariante), DateTime)
+                                    If IsDate(m_EMU_System.ReadPrivateProfileString(m_ControlArray(DurchlaufzahlInt32), "LastPositivUpdate", m_SoftwareVariante)) Then
+                                        m_LastControlUpdateDatum = CType(m_EMU_System.ReadPrivateProfileString(m_ControlArray(DurchlaufzahlInt32), "LastPositivUpdate", m_SoftwareVariante), DateTime)
                                     Else
                                         m_LastControlUpdateDatum = CType("1.1.2000", DateTime)
                                     End If
