@@ -380,7 +380,7 @@ Public Class cls_EMU_WebConnection
             File.Copy(m_LastError_FPN, m_LastError_FPN & ".txt", True)
 
             'write_SaveForEmail
-            Call WritePrivateProfileString(m_Ap_IniSection, "SaveForEmail", CStr(0), m_EMU_Netconnection.P_VCOF_Net_Update_IniFile_FPN)
+            Call WritePrivateProfileString(m_Ap_IniSection, "SaveForEmail", "0", m_EMU_Netconnection.P_VCOF_Net_Update_IniFile_FPN)
             Call WritePrivateProfileString(m_Ap_IniSection, "DateForEmail", CStr(Now), m_EMU_Netconnection.P_VCOF_Net_Update_IniFile_FPN)
 
 
@@ -898,7 +898,7 @@ Public Class cls_EMU_WebConnection
 
                             Select Case m_UpdateArt
                                 Case "1"
-                                    If CType(m_LastControlUpdateDatum, DateTime) <= (Now.AddDays(-1)) Then
+                                    If m_LastControlUpdateDatum <= (Now.AddDays(-1)) Then
                                         'Warnwenn älter als 1 Tag
                                         SetRangeRed(ObjWs.Cells(m_RowNr, 8))
                                         SetRangeRed(ObjWs.Cells(m_RowNr, 1))
@@ -906,7 +906,7 @@ Public Class cls_EMU_WebConnection
                                         'alles Okay
                                     End If
                                 Case "2"
-                                    If CType(m_LastControlUpdateDatum, DateTime) <= (Now.AddDays(-2)) Then
+                                    If m_LastControlUpdateDatum <= (Now.AddDays(-2)) Then
                                         'Warnwenn älter als 2 Tage
                                         SetRangeRed(ObjWs.Cells(m_RowNr, 8))
                                         SetRangeRed(ObjWs.Cells(m_RowNr, 1))
@@ -914,7 +914,7 @@ Public Class cls_EMU_WebConnection
                                         'alles Okay
                                     End If
                                 Case Else
-                                    If CType(m_LastControlUpdateDatum, DateTime) <= (Now.AddHours(-18)) Then
+                                    If m_LastControlUpdateDatum <= (Now.AddHours(-18)) Then
                                         'Warnwenn älter als 18 Stunden
                                         SetRangeRed(ObjWs.Cells(m_RowNr, 8))
                                         SetRangeRed(ObjWs.Cells(m_RowNr, 1))
