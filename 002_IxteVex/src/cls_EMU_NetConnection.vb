@@ -205,7 +205,7 @@ Public Class cls_EMU_NetConnection
                     VCOF_NET_StadaTextsDirectories(i) = m_Emu_System.ReadPrivateProfileString("Paths", "Standardtexte", VCOF_NET_SteuerungenPathNames(i))
                     ' Built by concatenation, so an empty Standardtexte entry gives a path from
                     ' the root.
-                    VCOF_NET_StadaTextsDirectoriesKanzleiBehandelt(i) = VCOF_NET_StadaTextsDirectories(i) & "\DurchKanzleiBehandelteTexte"
+                    VCOF_NET_StadaTextsDirectoriesKanzleiBehandelt(i) = VCOF_NET_StadaTextsDirectories(i) & "\" & CCOF_NET_StadaTextsDirectoriesKanzleiBehandeltRel
                     VCOF_NET_DBDirectories(i) = m_Emu_System.ReadPrivateProfileString("Paths", "Datenbanken", VCOF_NET_SteuerungenPathNames(i))
 
                     VCOF_NET_DB_TempBackUp_Directories(i) = VCOF_NET_DBDirectories(i)
