@@ -122,7 +122,7 @@ Public Class cls_EMU_SystemDB
 
             GL_Server(TheSystem_No).ConnectionContext.StatementTimeout = 1620
 
-            Dim MyFullBackupDevicceItem As New Microsoft.SqlServer.Management.Smo.BackupDeviceItem(TheTempBackUp_FPN, Microsoft.SqlServer.Management.Smo.DeviceType.File)
+            Dim MyFullBackupDeviceItem As New Microsoft.SqlServer.Management.Smo.BackupDeviceItem(TheTempBackUp_FPN, Microsoft.SqlServer.Management.Smo.DeviceType.File)
             Dim Mybackup As New Microsoft.SqlServer.Management.Smo.Backup()
             With Mybackup
                 .Action = Microsoft.SqlServer.Management.Smo.BackupActionType.Database
@@ -131,20 +131,20 @@ Public Class cls_EMU_SystemDB
                 .Database = GL_CatalogName(TheSystem_No)
 
                 .LogTruncation = Microsoft.SqlServer.Management.Smo.BackupTruncateLogType.TruncateOnly
-                .Devices.Add(MyFullBackupDevicceItem)
+                .Devices.Add(MyFullBackupDeviceItem)
                 .Incremental = False
                 .SqlBackup(GL_Server(TheSystem_No))
             End With
 
             If TheTempLogBackUp_FPN <> String.Empty Then
-                Dim MyFullBackupDevicceItemlog As New Microsoft.SqlServer.Management.Smo.BackupDeviceItem(TheTempLogBackUp_FPN, Microsoft.SqlServer.Management.Smo.DeviceType.File)
+                Dim MyLogBackupDeviceItem As New Microsoft.SqlServer.Management.Smo.BackupDeviceItem(TheTempLogBackUp_FPN, Microsoft.SqlServer.Management.Smo.DeviceType.File)
                 Dim MybackupLog As New Microsoft.SqlServer.Management.Smo.Backup()
                 With MybackupLog
                     .Action = Microsoft.SqlServer.Management.Smo.BackupActionType.Log
                     .BackupSetDescription = "Full Log backup of DBs"
                     .BackupSetName = GL_CatalogName(TheSystem_No) + " Log-Backup"
                     .Database = GL_CatalogName(TheSystem_No)
-                    .Devices.Add(MyFullBackupDevicceItemlog)
+                    .Devices.Add(MyLogBackupDeviceItem)
                     .Incremental = False
                     .SqlBackup(GL_Server(TheSystem_No))
                 End With
