@@ -137,7 +137,6 @@ Module ModuleMain
                 Call New StartAlreTixNetExt.frm_UpdateMessage().ShowDialog()
 
                 Try
-                    Dim Params = """" & MyApplicationPath.FullName & """"
                     System.Diagnostics.Process.Start(UpdaterExe.FullName, """" & MyApplicationPath.FullName & """")
                 Catch ex As Exception
                     Return False
