@@ -267,16 +267,12 @@ Module ModuleMain
 
     Private Function GetStartAlretixZip() As Byte()
 
-        Dim ZipBuf As Byte()
-
         Try
             If localAlreTixXpPath Is Nothing Then
                 GetlocalAlreTixXpPath()
             End If
 
-            ZipBuf = File.ReadAllBytes(Path.Combine(localAlreTixXpPath.FullName, "StartAlretix.zip"))
-
-            Return ZipBuf
+            Return File.ReadAllBytes(Path.Combine(localAlreTixXpPath.FullName, "StartAlretix.zip"))
 
         Catch ex As Exception
             Return Nothing
@@ -286,16 +282,12 @@ Module ModuleMain
 
     Private Function GetLocalUpdateDataVersionTxt() As String
 
-        Dim VersionTxt As String
-
         Try
             If localAlreTixXpPath Is Nothing Then
                 GetlocalAlreTixXpPath()
             End If
 
-            VersionTxt = File.ReadAllText(Path.Combine(localAlreTixXpPath.FullName, "VersionInfo.txt"))
-
-            Return VersionTxt
+            Return File.ReadAllText(Path.Combine(localAlreTixXpPath.FullName, "VersionInfo.txt"))
 
         Catch ex As Exception
             Return ""
