@@ -134,10 +134,10 @@ Public Class frm_Main
         GV_UpdateActions = GetSetting("JUMASXP", "PfadDefinition", "UpdateActions", String.Empty)
         GV_NameHauptarbeitsplatz = GetSetting("JUMASXP", "PfadDefinition", "NameHauptarbeitsplatz", String.Empty)
         GV_NoInstalationAtUpdate = GetSetting("JUMASXP", "PfadDefinition", "NoInstalationAtUpdate", "N")
-        GV_IniDatei_FPN = GetSetting("JUMASXP", "PfadDefinition", "APUpdateBerichteServerPath", String.Empty) & "\" & "AlreTixKundenUpdateAll.ini"
+        GV_IniDatei_FPN = GetSetting("JUMASXP", "PfadDefinition", "APUpdateBerichteServerPath", String.Empty) & "\" & GC_IniDatei_FN
         GV_SoftwareApp_FP = GetSetting("JUMASXP", "PfadDefinition", "SoftwareApp", String.Empty) 'Das ist der Pfad auf dem TerminalSserver  der AppUpdatePath == Heißt AP_UPDATE
-        GV_FileListeInstall_FPN = GV_SoftwareApp_FP & "\" & "FileListeInstall.txt"
-        GV_FileListeUpdate_FPN = GV_SoftwareApp_FP & "\" & "FileListeAndOrderUpdate.txt"
+        GV_FileListeInstall_FPN = GV_SoftwareApp_FP & "\" & GC_FileListeInstall_FN
+        GV_FileListeUpdate_FPN = GV_SoftwareApp_FP & "\" & GC_FileListeUpdate_FN
         GV_IstUpdateNotwendig = IstUpdateNotwendig()
         If GV_ShowTrace = "J" Then
             MsgBox("Position 005")
@@ -393,10 +393,10 @@ Public Class frm_Main
         Return 0
     End Function
     Private Function IstUpdateNotwendig() As Boolean
-        Dim TheFileName As String = GetSetting("JUMASXP", "PfadDefinition", "APUpdateInstallServerPath", String.Empty) & "\" & "FileListeInstall.txt"
-        Dim TheFileName2 As String = GetSetting("JUMASXP", "PfadDefinition", "APUpdateUpdateServerPath", String.Empty) & "\" & "FileListeAndOrderUpdate.txt"
-        Dim TheFileName3 As String = GetSetting("JUMASXP", "PfadDefinition", "SoftwareApp", String.Empty) & "\" & "FileListeInstall.txt"
-        Dim TheFileName4 As String = GetSetting("JUMASXP", "PfadDefinition", "SoftwareApp", String.Empty) & "\" & "FileListeAndOrderUpdate.txt"
+        Dim TheFileName As String = GetSetting("JUMASXP", "PfadDefinition", "APUpdateInstallServerPath", String.Empty) & "\" & GC_FileListeInstall_FN
+        Dim TheFileName2 As String = GetSetting("JUMASXP", "PfadDefinition", "APUpdateUpdateServerPath", String.Empty) & "\" & GC_FileListeUpdate_FN
+        Dim TheFileName3 As String = GetSetting("JUMASXP", "PfadDefinition", "SoftwareApp", String.Empty) & "\" & GC_FileListeInstall_FN
+        Dim TheFileName4 As String = GetSetting("JUMASXP", "PfadDefinition", "SoftwareApp", String.Empty) & "\" & GC_FileListeUpdate_FN
         Dim Info_First As New System.IO.FileInfo(TheFileName)
         Dim Info_Second As New System.IO.FileInfo(TheFileName2)
         Dim Info_Third As New System.IO.FileInfo(TheFileName3)
@@ -628,7 +628,7 @@ Public Class frm_Main
     Function GetFileListenAusServerUpdate() As Short
         Try
             Dim TheFileName As String
-            TheFileName = GetSetting("JUMASXP", "PfadDefinition", "APUpdateInstallServerPath", String.Empty) & "\" & "FileListeInstall.txt"
+            TheFileName = GetSetting("JUMASXP", "PfadDefinition", "APUpdateInstallServerPath", String.Empty) & "\" & GC_FileListeInstall_FN
             If System.IO.File.Exists(TheFileName) = False Then
                 MsgBox("Ihr Arbeitsplatz kann keine Verbindung zum Server herstellen." & vbNewLine &
                        "Der Programmstart muss abgebrochen werden." & vbNewLine &
@@ -638,7 +638,7 @@ Public Class frm_Main
                 Return -1
 
             End If
-            TheFileName = GetSetting("JUMASXP", "PfadDefinition", "APUpdateUpdateServerPath", String.Empty) & "\" & "FileListeAndOrderUpdate.txt"
+            TheFileName = GetSetting("JUMASXP", "PfadDefinition", "APUpdateUpdateServerPath", String.Empty) & "\" & GC_FileListeUpdate_FN
             If System.IO.File.Exists(TheFileName) = False Then
                 MsgBox("Ihr Arbeitsplatz kann keine Verbindung zum Server herstellen." & vbNewLine &
                        "Der Programmstart muss abgebrochen werden." & vbNewLine &
@@ -677,7 +677,7 @@ Public Class frm_Main
                 End If
             Else
                 Dim Info_First As New System.IO.FileInfo(GV_FileListeInstall_FPN)
-                Dim Info_Second As New System.IO.FileInfo(GetSetting("JUMASXP", "PfadDefinition", "APUpdateInstallServerPath", String.Empty) & "\" & "FileListeInstall.txt")
+                Dim Info_Second As New System.IO.FileInfo(GetSetting("JUMASXP", "PfadDefinition", "APUpdateInstallServerPath", String.Empty) & "\" & GC_FileListeInstall_FN)
                 If m_Take3 Then
                     MsgBox("Test102")
                 End If
@@ -696,7 +696,7 @@ Public Class frm_Main
             If m_Take3 Then
                 MsgBox("Test104")
             End If
-            Dim TheResult As String = My.Computer.FileSystem.ReadAllText(GetSetting("JUMASXP", "PfadDefinition", "APUpdateInstallServerPath", String.Empty) & "\" & "FileListeInstall.txt", System.Text.Encoding.Default)
+            Dim TheResult As String = My.Computer.FileSystem.ReadAllText(GetSetting("JUMASXP", "PfadDefinition", "APUpdateInstallServerPath", String.Empty) & "\" & GC_FileListeInstall_FN, System.Text.Encoding.Default)
             m_EMU_System.EMSplit(TheResult, TheListe, vbNewLine)
             For i = 1 To TheListe.GetUpperBound(0) - 1
                 Dim TheFileInformation() As String = Nothing
@@ -762,7 +762,7 @@ Public Class frm_Main
                     Case Else
                 End Select
             Next
-            System.IO.File.Copy(GetSetting("JUMASXP", "PfadDefinition", "APUpdateInstallServerPath", String.Empty) & "\" & "FileListeInstall.txt", GV_FileListeInstall_FPN, True)
+            System.IO.File.Copy(GetSetting("JUMASXP", "PfadDefinition", "APUpdateInstallServerPath", String.Empty) & "\" & GC_FileListeInstall_FN, GV_FileListeInstall_FPN, True)
             Dim TheTempPath As String = System.Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\" & "AlreTixTemp"
             If System.IO.File.Exists(TheTempPath & "\" & "RegisterListeBasic.bat") Then
                 System.IO.File.Delete(TheTempPath & "\" & "RegisterListeBasic.bat")
@@ -815,7 +815,7 @@ Public Class frm_Main
                 End If
             Else
                 Dim Info_First As New System.IO.FileInfo(GV_FileListeUpdate_FPN)
-                Dim Info_Second As New System.IO.FileInfo(GetSetting("JUMASXP", "PfadDefinition", "APUpdateUpdateServerPath", String.Empty) & "\" & "FileListeAndOrderUpdate.txt")
+                Dim Info_Second As New System.IO.FileInfo(GetSetting("JUMASXP", "PfadDefinition", "APUpdateUpdateServerPath", String.Empty) & "\" & GC_FileListeUpdate_FN)
                 If m_Take3 Then
                     MsgBox("Test204")
                 End If
@@ -834,7 +834,7 @@ Public Class frm_Main
                 Return 0
             End If
             Dim TheListe() As String = Nothing
-            Dim TheResult As String = My.Computer.FileSystem.ReadAllText(GetSetting("JUMASXP", "PfadDefinition", "APUpdateUpdateServerPath", String.Empty) & "\" & "FileListeAndOrderUpdate.txt", System.Text.Encoding.Default)
+            Dim TheResult As String = My.Computer.FileSystem.ReadAllText(GetSetting("JUMASXP", "PfadDefinition", "APUpdateUpdateServerPath", String.Empty) & "\" & GC_FileListeUpdate_FN, System.Text.Encoding.Default)
 
 
             m_EMU_System.EMSplit(TheResult, TheListe, vbNewLine)
@@ -899,7 +899,7 @@ Public Class frm_Main
                     Case Else
                 End Select
             Next
-            System.IO.File.Copy(GetSetting("JUMASXP", "PfadDefinition", "APUpdateUpdateServerPath", String.Empty) & "\" & "FileListeAndOrderUpdate.txt", GV_FileListeUpdate_FPN, True)
+            System.IO.File.Copy(GetSetting("JUMASXP", "PfadDefinition", "APUpdateUpdateServerPath", String.Empty) & "\" & GC_FileListeUpdate_FN, GV_FileListeUpdate_FPN, True)
             m_EMU_System.WritePCInfos_PositvUpdate(GV_IniDatei_FPN)
             If RegisterListe.ToString.Length <= 10 Then
             Else

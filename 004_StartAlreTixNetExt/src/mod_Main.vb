@@ -8,11 +8,11 @@ Module mod_Main
     Public Const GC_FileListeInstall_FN As String = "FileListeInstall.txt"
     Public Const GC_FileListeUpdate_FN As String = "FileListeAndOrderUpdate.txt"
     ''' <summary>
-    ''' Built once at module start from literal names, not the GC_ constants, so later changes to
-    ''' those or GV_SoftwareApp_FP do not reach these paths.
+    ''' Built once at module start, so a later change of GV_SoftwareApp_FP does not reach these
+    ''' paths.
     ''' </summary>
-    Public GV_FileListeInstall_FPN As String = $"{GV_SoftwareApp_FP}\FileListeInstall.txt"
-    Public GV_FileListeUpdate_FPN As String = $"{GV_SoftwareApp_FP}\FileListeAndOrderUpdate.txt"
+    Public GV_FileListeInstall_FPN As String = $"{GV_SoftwareApp_FP}\{GC_FileListeInstall_FN}"
+    Public GV_FileListeUpdate_FPN As String = $"{GV_SoftwareApp_FP}\{GC_FileListeUpdate_FN}"
     Public GV_IsTerminalServerConnected As String
     Public GV_IsTerminalServerUpdatePC As String
     Public Const GC_IniDatei_FN As String = "AlreTixKundenUpdateAll.ini"
