@@ -338,7 +338,7 @@ Public Class frm_Main
     Private Sub ButtonApServerUpdatePfad_Click(sender As Object, e As EventArgs) Handles ButtonApServerUpdatePfad.Click
         AskUpdatePath()
     End Sub
-    Private m_Take3 As Boolean = False
+    Private m_ShowTestMessages As Boolean = False
     Private Sub frm_Main_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyUp
         If e.KeyData = Keys.D1 Then
             FormBorderStyle = FormBorderStyle.Fixed3D
@@ -352,7 +352,7 @@ Public Class frm_Main
             ButtonApServerUpdatePfad.Visible = True
             m_DoNotRunAutomatic = True
         ElseIf e.KeyData = Keys.D3 Then
-            m_Take3 = True
+            m_ShowTestMessages = True
         End If
 
     End Sub
@@ -369,7 +369,7 @@ Public Class frm_Main
             ButtonApServerUpdatePfad.Visible = True
             m_DoNotRunAutomatic = True
         ElseIf e.KeyChar = "3"c Then
-            m_Take3 = True
+            m_ShowTestMessages = True
         End If
 
     End Sub
@@ -378,13 +378,13 @@ Public Class frm_Main
         ButtonWordGeschlossen.Visible = False
     End Sub
     Private Function AllUpdates() As Integer
-        If m_Take3 Then
+        If m_ShowTestMessages Then
             MsgBox("Test8")
         End If
         If BasicInstallation() <> 0 Then
             Return -1
         End If
-        If m_Take3 Then
+        If m_ShowTestMessages Then
             MsgBox("Test6")
         End If
         If UpdateInstallation() <> 0 Then
@@ -672,13 +672,13 @@ Public Class frm_Main
             End If
             If System.IO.File.Exists(GV_FileListeInstall_FPN) = False Then
                 IsInstallationNecessary = True
-                If m_Take3 Then
+                If m_ShowTestMessages Then
                     MsgBox("Test101")
                 End If
             Else
                 Dim Info_First As New System.IO.FileInfo(GV_FileListeInstall_FPN)
                 Dim Info_Second As New System.IO.FileInfo(GetSetting("JUMASXP", "PfadDefinition", "APUpdateInstallServerPath", String.Empty) & "\" & GC_FileListeInstall_FN)
-                If m_Take3 Then
+                If m_ShowTestMessages Then
                     MsgBox("Test102")
                 End If
                 If Info_First.LastWriteTime <> Info_Second.LastWriteTime Then
@@ -687,13 +687,13 @@ Public Class frm_Main
 
             End If
             If IsInstallationNecessary = False Then
-                If m_Take3 Then
+                If m_ShowTestMessages Then
                     MsgBox("Test103")
                 End If
                 Return 0
             End If
             Dim TheListe() As String = Nothing
-            If m_Take3 Then
+            If m_ShowTestMessages Then
                 MsgBox("Test104")
             End If
             Dim TheResult As String = My.Computer.FileSystem.ReadAllText(GetSetting("JUMASXP", "PfadDefinition", "APUpdateInstallServerPath", String.Empty) & "\" & GC_FileListeInstall_FN, System.Text.Encoding.Default)
@@ -701,7 +701,7 @@ Public Class frm_Main
             For i = 1 To TheListe.GetUpperBound(0) - 1
                 Dim TheFileInformation() As String = Nothing
                 If TheListe(i).Length > 3 Then
-                    If m_Take3 Then
+                    If m_ShowTestMessages Then
                         MsgBox("Test105")
                     End If
                     m_EMU_System.EMSplit(TheListe(i), TheFileInformation, m_EMU_System.P_CAOF_Break)
@@ -738,7 +738,7 @@ Public Class frm_Main
             Next
             For i = 0 To TheFilesIndex - 1
                 Dim FileToUpdate = New System.IO.FileInfo(TheFiles(i))
-                If m_Take3 Then
+                If m_ShowTestMessages Then
                     MsgBox("Test106")
                 End If
 
@@ -805,30 +805,30 @@ Public Class frm_Main
                     Return 0
                 End If
             End If
-            If m_Take3 Then
+            If m_ShowTestMessages Then
                 MsgBox("Test202")
             End If
             If System.IO.File.Exists(GV_FileListeUpdate_FPN) = False Then
                 IsUpdateNecessary = True
-                If m_Take3 Then
+                If m_ShowTestMessages Then
                     MsgBox("Test203")
                 End If
             Else
                 Dim Info_First As New System.IO.FileInfo(GV_FileListeUpdate_FPN)
                 Dim Info_Second As New System.IO.FileInfo(GetSetting("JUMASXP", "PfadDefinition", "APUpdateUpdateServerPath", String.Empty) & "\" & GC_FileListeUpdate_FN)
-                If m_Take3 Then
+                If m_ShowTestMessages Then
                     MsgBox("Test204")
                 End If
                 If Info_First.LastWriteTime <> Info_Second.LastWriteTime Then
                     IsUpdateNecessary = True
-                    If m_Take3 Then
+                    If m_ShowTestMessages Then
                         MsgBox("Test205")
                     End If
                 End If
 
             End If
             If IsUpdateNecessary = False Then
-                If m_Take3 Then
+                If m_ShowTestMessages Then
                     MsgBox("Test206")
                 End If
                 Return 0
@@ -839,7 +839,7 @@ Public Class frm_Main
 
             m_EMU_System.EMSplit(TheResult, TheListe, vbNewLine)
             For i = 1 To TheListe.GetUpperBound(0) - 1
-                If m_Take3 Then
+                If m_ShowTestMessages Then
                     MsgBox("Test207")
                 End If
                 Dim TheFileInformation() As String = Nothing
@@ -885,7 +885,7 @@ Public Class frm_Main
             Next
             For i = 0 To TheFilesIndex - 1
                 Dim FileToUpdate = New System.IO.FileInfo(TheFiles(i))
-                If m_Take3 Then
+                If m_ShowTestMessages Then
                     MsgBox("Test208")
                 End If
                 Select Case FileToUpdate.Name
