@@ -356,7 +356,7 @@ Public Class frm_Main
         End If
 
     End Sub
-    Public Sub Form1_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles Me.KeyPress
+    Public Sub frm_Main_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles Me.KeyPress
         If e.KeyChar = "1"c Then
             FormBorderStyle = FormBorderStyle.Fixed3D
             Dim TheColor As Color = System.Drawing.Color.AliceBlue
