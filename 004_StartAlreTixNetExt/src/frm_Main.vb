@@ -216,8 +216,7 @@ Public Class frm_Main
                         If GV_ShowTraceP = "J" Then
                             TraceToFile("Position 014 " & Now.ToString)
                         End If
-                        Dim TheUpdateAction As String = GV_UpdateActions
-                        If TheUpdateAction.Contains("NurUpdate") Then
+                        If GV_UpdateActions.Contains("NurUpdate") Then
                         Else
                             If GV_ShowTrace = "J" Then
                                 MsgBox("Position 015")
@@ -284,8 +283,7 @@ Public Class frm_Main
                     If GV_ShowTraceP = "J" Then
                         TraceToFile("Position 022 " & Now.ToString)
                     End If
-                    Dim TheUpdateAction As String = GV_UpdateActions
-                    If TheUpdateAction.Contains("NurUpdate") Then
+                    If GV_UpdateActions.Contains("NurUpdate") Then
                     Else
                         If GV_ShowTrace = "J" Then
                             MsgBox("Position 023")
@@ -304,8 +302,7 @@ Public Class frm_Main
             If GV_ShowTraceP = "J" Then
                 TraceToFile("Position 024 " & Now.ToString)
             End If
-            Dim TheUpdateAction As String = GV_UpdateActions
-            If TheUpdateAction.Contains("NurUpdate") Then
+            If GV_UpdateActions.Contains("NurUpdate") Then
             Else
                 If GV_ShowTrace = "J" Then
                     MsgBox("Position 025")
@@ -342,8 +339,7 @@ Public Class frm_Main
     Private Sub frm_Main_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyUp
         If e.KeyData = Keys.D1 Then
             FormBorderStyle = FormBorderStyle.Fixed3D
-            Dim TheColor As Color = System.Drawing.Color.AliceBlue
-            TransparencyKey = TheColor
+            TransparencyKey = System.Drawing.Color.AliceBlue
             Timer1.Stop()
             Timer1.Dispose()
             ButtonAlreTixPfad.Visible = True
@@ -359,8 +355,7 @@ Public Class frm_Main
     Public Sub frm_Main_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles Me.KeyPress
         If e.KeyChar = "1"c Then
             FormBorderStyle = FormBorderStyle.Fixed3D
-            Dim TheColor As Color = System.Drawing.Color.AliceBlue
-            TransparencyKey = TheColor
+            TransparencyKey = System.Drawing.Color.AliceBlue
             Timer1.Stop()
             Timer1.Dispose()
             ButtonAlreTixPfad.Visible = True
@@ -446,7 +441,7 @@ Public Class frm_Main
     End Sub
     Private Function GetLocalProcessOwner(ByVal pid As Integer) As String
         Try
-            Dim pOwner As String = New String("")
+            Dim pOwner As String = ""
             Dim query1 As ObjectQuery = New ObjectQuery("Select * From Win32_Process where Handle='" & pid & "'")
             Dim searcher1 As ManagementObjectSearcher = New ManagementObjectSearcher(query1)
             For Each disk As ManagementObject In searcher1.Get
@@ -939,9 +934,7 @@ Public Class frm_Main
     Sub Registerfile(ByVal TheFile_FPN As String)
         Try
             Dim proc As New Process()
-            Dim exec As String
-            exec = "regsvr32.exe"
-            proc.StartInfo.FileName = exec
+            proc.StartInfo.FileName = "regsvr32.exe"
             proc.StartInfo.Arguments = " /s " & """" & TheFile_FPN & """"
             proc.StartInfo.UseShellExecute = True
             proc.StartInfo.Verb = "runas"
@@ -964,9 +957,7 @@ Public Class frm_Main
     Sub UnRegisterfile(TheFile_FPN)
         Try
             Dim proc As New Process()
-            Dim exec As String
-            exec = "regsvr32.exe"
-            proc.StartInfo.FileName = exec
+            proc.StartInfo.FileName = "regsvr32.exe"
             proc.StartInfo.Arguments = " /s /u " + """" + TheFile_FPN + ControlChars.Quote
             proc.StartInfo.UseShellExecute = True
             proc.StartInfo.Verb = "runas"
