@@ -444,10 +444,10 @@ Public Class frm_Main
             Dim pOwner As String = ""
             Dim query1 As ObjectQuery = New ObjectQuery("Select * From Win32_Process where Handle='" & pid & "'")
             Dim searcher1 As ManagementObjectSearcher = New ManagementObjectSearcher(query1)
-            For Each disk As ManagementObject In searcher1.Get
+            For Each TheWin32Process As ManagementObject In searcher1.Get
                 Dim OwnerInfo(1) As String
 
-                disk.InvokeMethod("GetOwner", OwnerInfo)
+                TheWin32Process.InvokeMethod("GetOwner", OwnerInfo)
                 pOwner = OwnerInfo(0).ToString
 
                 Exit For
@@ -763,9 +763,9 @@ Public Class frm_Main
                 System.IO.File.Delete(TheTempPath & "\" & "RegisterListeBasic.bat")
             End If
             IO.Directory.CreateDirectory(TheTempPath)
-            Dim mySecondReadStream As New IO.StreamWriter(TheTempPath & "\" & "RegisterListeBasic.bat", False, System.Text.Encoding.GetEncoding(437))
-            mySecondReadStream.Write(RegisterListe.ToString)
-            mySecondReadStream.Close()
+            Dim myRegisterListeWriter As New IO.StreamWriter(TheTempPath & "\" & "RegisterListeBasic.bat", False, System.Text.Encoding.GetEncoding(437))
+            myRegisterListeWriter.Write(RegisterListe.ToString)
+            myRegisterListeWriter.Close()
             Dim proc As New Process()
             Dim FileName As String
             FileName = TheTempPath & "\" & "RegisterListeBasic.bat"
@@ -903,14 +903,14 @@ Public Class frm_Main
                     System.IO.File.Delete(TheTempPath & "\" & "RegisterListeUpdate.bat")
                 End If
                 IO.Directory.CreateDirectory(TheTempPath)
-                Dim mySecondReadStream As New IO.StreamWriter(TheTempPath & "\" & "RegisterListeUpdate.bat", False, System.Text.Encoding.GetEncoding(437))
-                mySecondReadStream.Write(RegisterListe.ToString)
-                mySecondReadStream.Close()
+                Dim myRegisterListeWriter As New IO.StreamWriter(TheTempPath & "\" & "RegisterListeUpdate.bat", False, System.Text.Encoding.GetEncoding(437))
+                myRegisterListeWriter.Write(RegisterListe.ToString)
+                myRegisterListeWriter.Close()
                 Dim proc As New Process
-                Dim RegisterUpdateDll As String
+                Dim RegisterUpdateExe As String
 
-                RegisterUpdateDll = System.IO.Path.Combine(GV_SoftwareApp_FP, "RegisterUpdate.exe")
-                proc.StartInfo.FileName = RegisterUpdateDll
+                RegisterUpdateExe = System.IO.Path.Combine(GV_SoftwareApp_FP, "RegisterUpdate.exe")
+                proc.StartInfo.FileName = RegisterUpdateExe
                 proc.StartInfo.Arguments = """" & System.IO.Path.Combine(GV_SoftwareApp_FP, "JuMaSXP.exe") & """ " & """" & System.IO.Path.Combine(TheTempPath, "RegisterListeUpdate.bat") & """"
                 proc.StartInfo.UseShellExecute = True
                 If My.Computer.Info.OSVersion >= "6" Then
