@@ -442,17 +442,17 @@ Public Class cls_EMU_WebConnection
     Public Sub SaveActionAndErrorToWeb()
         Try
             Call Save_ClientFile_CompCrypt_ToWeb(m_EMU_Netconnection.P_VCOF_Net_Update_LastAction_FPN,
-                                                     "ftp://www.vendor.example/RelatingClients/$KUNDE$/LastActionUpdate.compcrypt".Replace("$KUNDE$", New cls_EMU_System().KundeNummer(1)))
+                                                     "ftp://www.vendor.example/RelatingClients/$KUNDE$/LastActionUpdate.compcrypt".Replace(CAOF_Kunde_Replace_Key, New cls_EMU_System().KundeNummer(1)))
 
             Call Save_ClientFile_CompCrypt_ToWeb(m_EMU_Netconnection.P_VCOF_Net_Update_LastError_FPN,
-                                                  "ftp://www.vendor.example/RelatingClients/$KUNDE$/LastErrorUpdate.compcrypt".Replace("$KUNDE$", New cls_EMU_System().KundeNummer(1)))
+                                                  "ftp://www.vendor.example/RelatingClients/$KUNDE$/LastErrorUpdate.compcrypt".Replace(CAOF_Kunde_Replace_Key, New cls_EMU_System().KundeNummer(1)))
         Catch ex As Exception
             Try
                 Call Save_ClientFile_CompCrypt_ToWeb(m_EMU_Netconnection.P_VCOF_Net_Update_LastAction_FPN,
-                                                                 "ftp://www.vendor.example/RelatingClients/$KUNDE$/LastActionUpdate.compcrypt".Replace("$KUNDE$", "999997"))
+                                                                 "ftp://www.vendor.example/RelatingClients/$KUNDE$/LastActionUpdate.compcrypt".Replace(CAOF_Kunde_Replace_Key, "999997"))
 
                 Call Save_ClientFile_CompCrypt_ToWeb(m_EMU_Netconnection.P_VCOF_Net_Update_LastError_FPN,
-                                                  "ftp://www.vendor.example/RelatingClients/$KUNDE$/LastErrorUpdate.compcrypt".Replace("$KUNDE$", "999997"))
+                                                  "ftp://www.vendor.example/RelatingClients/$KUNDE$/LastErrorUpdate.compcrypt".Replace(CAOF_Kunde_Replace_Key, "999997"))
 
             Catch ex2 As Exception
                 Throw
@@ -474,7 +474,7 @@ Public Class cls_EMU_WebConnection
         End Try
     End Sub
 
-    Public Sub Read_ClientFile_Compcrypt_FromWeb_ToStringArray(ByVal TheFileName As String, ByRef TheStringArray() As String, Optional ByVal TheSplit As String = "_$GroupBreak#_")
+    Public Sub Read_ClientFile_Compcrypt_FromWeb_ToStringArray(ByVal TheFileName As String, ByRef TheStringArray() As String, Optional ByVal TheSplit As String = CAOF_GroupBreak)
         Dim m_TheDest_FPN As String
         Try
             m_TheDest_FPN = Path.Combine(Path.Combine(GetSetting("JUMASXP", "AlreTixUpdate", "SpecialUpdateSicherungPfad", ""), "Installation\ApUpdateInstall\Install"), "UpdateTemp.txt")
@@ -657,7 +657,7 @@ Public Class cls_EMU_WebConnection
 
         Dim m_LastControlUpdateDatum As Date = Nothing
 
-        Dim m_Ziel_AddTime As String = m_EmUpdateService.P_CPOF_Service_Back_FPN.Replace("$DATETIME$", Now.ToString("yyMMddhhmmss"))
+        Dim m_Ziel_AddTime As String = m_EmUpdateService.P_CPOF_Service_Back_FPN.Replace(CAOF_DATETIME_Replace_Key, Now.ToString("yyMMddhhmmss"))
         Dim m_AllgemeineUpdateDatum As String = m_EmUpdateService.GetLastUpdateDate()
         Dim m_ApUpdateDatum As String = m_EmUpdateService.GetLastApUpdateDate()
 
@@ -761,18 +761,18 @@ Public Class cls_EMU_WebConnection
                     'Änderung 09.12.22
                     'Pfade definieren wo und welche ini Datei abgespeichert wird
                     Dim m_LastAction_CopyFile As String = My.Computer.FileSystem.CombinePath(m_Kunde, m_EmUpdateService.P_CPOF_Action_FN)
-                    m_Action_FPN = m_LastAction_CopyFile.Replace("$DATETIME$", Now.ToString("yyMMddhhmmss"))
+                    m_Action_FPN = m_LastAction_CopyFile.Replace(CAOF_DATETIME_Replace_Key, Now.ToString("yyMMddhhmmss"))
 
                     Dim m_LastError_CopyFile As String = My.Computer.FileSystem.CombinePath(m_Kunde, m_EmUpdateService.P_CPOF_Error_FN)
-                    m_Error_FPN = m_LastError_CopyFile.Replace("$DATETIME$", Now.ToString("yyMMddhhmmss"))
+                    m_Error_FPN = m_LastError_CopyFile.Replace(CAOF_DATETIME_Replace_Key, Now.ToString("yyMMddhhmmss"))
 
                     Dim m_LastInfo_CopyFile As String = My.Computer.FileSystem.CombinePath(m_Kunde, m_EmUpdateService.P_CPOF_Info_FN)
-                    m_SoftwareVariante = m_LastInfo_CopyFile.Replace("$DATETIME$", Now.ToString("yyMMddhhmmss"))
+                    m_SoftwareVariante = m_LastInfo_CopyFile.Replace(CAOF_DATETIME_Replace_Key, Now.ToString("yyMMddhhmmss"))
 
 
-                    Dim m_LastAction_WebPFN As String = m_EmUpdateService.P_CPON_KundenLastAction_FPN.Replace("$KUNDE$", m_KundenDir)
-                    Dim m_LastError_WebFPN As String = m_EmUpdateService.P_CPON_KundenLastError_FPN.Replace("$KUNDE$", m_KundenDir)
-                    Dim m_LastInfo_WebFPN As String = m_EmUpdateService.P_CPON_KundenInfo_FPN.Replace("$KUNDE$", m_KundenDir)
+                    Dim m_LastAction_WebPFN As String = m_EmUpdateService.P_CPON_KundenLastAction_FPN.Replace(CAOF_Kunde_Replace_Key, m_KundenDir)
+                    Dim m_LastError_WebFPN As String = m_EmUpdateService.P_CPON_KundenLastError_FPN.Replace(CAOF_Kunde_Replace_Key, m_KundenDir)
+                    Dim m_LastInfo_WebFPN As String = m_EmUpdateService.P_CPON_KundenInfo_FPN.Replace(CAOF_Kunde_Replace_Key, m_KundenDir)
 
 
                     Try
