@@ -262,8 +262,8 @@ Public Class cls_EMU_NetConnection
             Dim mySectionName As String = m_Emu_System.P_CAOF_LastInfoUpdate_Ini_SectionName_Global
             Dim mySection As String = m_Emu_System.ReadPrivateProfileString(mySectionName, "TransferPerEmail", myEmu_NetConnection.P_VCOF_Net_Update_IniFile_FPN)
             ' The customer number of system 1 fills $KUNDE$.
-            If mySection <> "J" Then myEmu_WebConnection.Read_ClientFile_Compcrypt_FromWeb("http://update.example/RelatingClients/$KUNDE$/LastActionUpdate.compcrypt".Replace(CAOF_Kunde_Replace_Key, New cls_EMU_System().KundeNummer(1)), P_VCOF_Net_Update_LastAction_FPN)
-            If mySection <> "J" Then myEmu_WebConnection.Read_ClientFile_Compcrypt_FromWeb("http://update.example/RelatingClients/$KUNDE$/LastErrorUpdate.compcrypt".Replace(CAOF_Kunde_Replace_Key, New cls_EMU_System().KundeNummer(1)), P_VCOF_Net_Update_LastError_FPN)
+            If mySection <> "J" Then myEmu_WebConnection.Read_ClientFile_Compcrypt_FromWeb("http://update.example/RelatingClients/$KUNDE$/LastActionUpdate.compcrypt".Replace(CAOF_Kunde_Replace_Key, m_Emu_System.KundeNummer(1)), P_VCOF_Net_Update_LastAction_FPN)
+            If mySection <> "J" Then myEmu_WebConnection.Read_ClientFile_Compcrypt_FromWeb("http://update.example/RelatingClients/$KUNDE$/LastErrorUpdate.compcrypt".Replace(CAOF_Kunde_Replace_Key, m_Emu_System.KundeNummer(1)), P_VCOF_Net_Update_LastError_FPN)
 
             ' Old content comes first, so the log grows with every run. AppendLine adds a line
             ' break after each part.

@@ -442,10 +442,10 @@ Public Class cls_EMU_WebConnection
     Public Sub SaveActionAndErrorToWeb()
         Try
             Call Save_ClientFile_CompCrypt_ToWeb(m_EMU_Netconnection.P_VCOF_Net_Update_LastAction_FPN,
-                                                     "ftp://www.vendor.example/RelatingClients/$KUNDE$/LastActionUpdate.compcrypt".Replace(CAOF_Kunde_Replace_Key, New cls_EMU_System().KundeNummer(1)))
+                                                     "ftp://www.vendor.example/RelatingClients/$KUNDE$/LastActionUpdate.compcrypt".Replace(CAOF_Kunde_Replace_Key, m_EMU_System.KundeNummer(1)))
 
             Call Save_ClientFile_CompCrypt_ToWeb(m_EMU_Netconnection.P_VCOF_Net_Update_LastError_FPN,
-                                                  "ftp://www.vendor.example/RelatingClients/$KUNDE$/LastErrorUpdate.compcrypt".Replace(CAOF_Kunde_Replace_Key, New cls_EMU_System().KundeNummer(1)))
+                                                  "ftp://www.vendor.example/RelatingClients/$KUNDE$/LastErrorUpdate.compcrypt".Replace(CAOF_Kunde_Replace_Key, m_EMU_System.KundeNummer(1)))
         Catch ex As Exception
             Try
                 Call Save_ClientFile_CompCrypt_ToWeb(m_EMU_Netconnection.P_VCOF_Net_Update_LastAction_FPN,
